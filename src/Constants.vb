@@ -442,6 +442,23 @@ End Module
     '/****************************************************************************************/
 
     '/*------ Backup & Restore Errors																*/
+    ''' <summary>
+    ''' Client table 1 parameter that resets a panel, and the value that reboots it into firmware update.
+    ''' </summary>
+    Public Enum pr_TYP As Byte
+        pr_xxx = 52
+    End Enum
+    Public Enum eReset As Byte
+        eFwUppdate = 2
+    End Enum
+    ''' <summary>
+    ''' USB key connections, beyond the VMInstruments.ConnType values.
+    ''' </summary>
+    Public Enum eSerialCom As Byte
+        eUSBKey = 9
+        eUSBKeyAlt = 10
+    End Enum
+
     Public Enum eBck_Result As Byte
         ''' <summary>
         ''' As Byte lets a received status byte be cast straight to this type. A byte with no member
@@ -523,6 +540,38 @@ End Module
 ''-------------------------------------------------------------------------------------------------
 
 Namespace VMInstruments
+
+    ''' <summary>
+    ''' Connection type stored as ini [Settings] Type (default 6, DpmCs).
+    ''' </summary>
+    Public Enum ConnType As Byte
+        Local = 0
+        TelnetBridge
+        TelnetService
+        Com
+        VMStudioBridge
+        VMStudioService
+        DpmCs
+        DpmFt232_vm15
+        DpmFt232_vm25
+    End Enum
+
+    Public Enum eNode As UInt32
+        Bootloader = FirmwareIds.Bootloader
+    End Enum
+
+    ''' <summary>
+    ''' Firmware type id: the low four bits of the FW type byte. 2, 3, 4, 9 and 10 are handled as literals.
+    ''' </summary>
+    Public Enum eFwVer As Byte
+        APP_MSBOOT_GENERIC_SXAPP = 0
+        APP_MSAPP_GENERIC_SXAPP = 1
+        APP_MSINSTX60BS_GENERIC_SXAPP = 5
+        APP_MS2YK21BT_GENERIC_SXAPP = 6
+        APP_MS2YK21MT_GENERIC_SXAPP = 7
+        APP_MS2YK21ST_GENERIC_SXAPP = 8
+        APP_ERR = &HF
+    End Enum
 
     Public Enum eBoot_Status_Code As Byte
         BootReady = 0

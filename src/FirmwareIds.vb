@@ -7,6 +7,7 @@ Public Enum FirmwareIds As UInt32
     Alt1Firmware = 5
     MainSoftware = 10
     Bootloader = 15
+    RackVM = 20
 
     unknown = &HFF
 End Enum

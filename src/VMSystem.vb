@@ -1588,7 +1588,7 @@ Public Class VMSystem
 
     End Function
 
-    Public Function StopPolling(iDevMsk As UInt32, Optional bDisMln As Boolean = False) As Boolean
+    Public Function StopPolling(Optional iDevMsk As UInt32 = UInt32.MaxValue, Optional bDisMln As Boolean = False) As Boolean
 
         Dim bTmpCmd(4) As Byte
         Dim bRcv(2) As Byte

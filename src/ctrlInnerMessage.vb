@@ -4,6 +4,8 @@ Public Class ctrlInnerMessage
         QuestionIco = 1
         WarningIco = 2
         ErrorIcon = 3
+        Info = InfoIco
+        ErrInit = ErrorIcon
     End Enum
     Public Sub ShowMsg(ByVal ctrParent As Control, Optional sMsg As String = Nothing, Optional type As eTypeMessage = -1, Optional CoundDown As Integer = 0, Optional parameter As Object = Nothing, Optional ShowCountDown As Boolean = True)
         ShowMsg(ctrParent, Me.Size, sMsg, type, CoundDown, parameter, ShowCountDown)

@@ -54,6 +54,18 @@ Public Enum eHMI_Img As UInt64
     VMLink_Setup
     VMLink_SearchStop
 
+    GRD_V
+    GRD_X
+    GRD_R
+    IMG_CON
+    IMG_DISC
+    IMG_CONFIG
+    IMG_SIGNAL1
+    IMG_SIGNAL2
+    ImgUpdate
+    ImgCancel
+    ImgKey
+
     ''' <summary>
     ''' These two values are set explicitly and do not follow on from the members above.
     ''' </summary>

@@ -73,6 +73,17 @@ Public Class frmUpdater
         End Get
     End Property
 
+    ''' <summary>
+    ''' The firmwares selected for that instrument, or Nothing when the package has none for it.
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal KeyIstrument As String) As Dictionary(Of String, Firmware)
+        Get
+            Dim instr As VMInstruments.Instrument = cDevsStrums(KeyIstrument)
+            If instr Is Nothing OrElse Not AvailableFirmwares.Exists(Function(f) f.Instrument = instr.Sigla) Then Return Nothing
+            Return SelectedFirmwares(KeyIstrument)
+        End Get
+    End Property
+
     Public ReadOnly Property AllowDownversioning() As Boolean
         Get
             Return chkAllowDownversioning.Checked
@@ -403,7 +414,7 @@ Public Class frmUpdater
                                     Case "VFPGA"
                                         req.Value.Version = New VMInstruments.DeviceVersion(instr.FPGAVersion) 'FPGAVersion
                                     Case "VSCADA"
-                                        req.Value.Version = cVMSys(True)
+                                        req.Value.Version = cVMSys.ScadaVersion(True)
                                     Case "VSERVICE"
                                         req.Value.Version = New VMInstruments.DeviceVersion(HumanReadableVersion)
                                     Case "VBCK"

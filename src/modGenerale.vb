@@ -194,7 +194,7 @@ Module modGenerale
     Private Function GetHumanReadableVersion(ver As String) As String
         If ver Is Nothing Then Return "--"
         Dim vs() As String
-        vs = ver.Replace(" ", "").Split(".", ",")
+        vs = ver.Replace(" ", "").Split({"."c, ","c})
 
         Return vs(0) & "." & vs(1) & "." & DecodeRevision(UInt16.Parse(vs(2))) & " " & DecodeHM(UInt16.Parse(vs(3)))
     End Function
@@ -204,7 +204,7 @@ Module modGenerale
     Private Function GetHumanReadableVersionWidtOutBuild(ver As String) As String
         If ver Is Nothing Then Return "--"
         Dim vs() As String
-        vs = ver.Replace(" ", "").Split(".", ",")
+        vs = ver.Replace(" ", "").Split({"."c, ","c})
 
         Return vs(0) & "." & vs(1) & "." & DecodeRevision(UInt16.Parse(vs(2))) & " "
     End Function
@@ -830,6 +830,18 @@ Module modGenerale
             UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0025", "Apply mods on VMLink ", eHMI_Img.VMLink_Apply, "Cmd_xx_VMLinkApply")
             UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0026", "VMLink setup ", eHMI_Img.VMLink_Setup, "Cmd_xx_VMLinkSetup")
             UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0027", "Stop VMLink search  ", eHMI_Img.VMLink_SearchStop, "Cmd_xx_VMLinkSearchStop")
+
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0028", My.Resources.sTooltipRestore, eHMI_Img.GRD_V, "Srv_OK")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0029", My.Resources.sTooltipCancel, eHMI_Img.GRD_X, "Srv_KO")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0030", My.Resources.sTooltipLogin, eHMI_Img.GRD_R, "Srv_User")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0031", "Search VMLink ", eHMI_Img.IMG_CON, "Cmd_xx_VMLinkSearch")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0032", "Stop VMLink search  ", eHMI_Img.IMG_DISC, "Cmd_xx_VMLinkSearchStop")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0033", "VMLink setup ", eHMI_Img.IMG_CONFIG, "Cmd_xx_VMLinkSetup")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0034", "VMLink signal ON ", eHMI_Img.IMG_SIGNAL1, "Cmd_xx_VMLinkSignalOn")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0035", "VMLink signal OFF ", eHMI_Img.IMG_SIGNAL2, "Cmd_xx_VMLinkSignalOff")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0036", My.Resources.sTooltipFWUpgrade, eHMI_Img.ImgUpdate, "Srv_Fw_Up")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0037", My.Resources.sTooltipCancel, eHMI_Img.ImgCancel, "Srv_KO")
+            UI_AddImage(eHMI_ImgType.eCmd, eHMI_ImgMode.ON_, "0038", My.Resources.sTooltipLogin, eHMI_Img.ImgKey, "Srv_User")
         Catch ex As Exception
             DebugAssert(ex)
         End Try

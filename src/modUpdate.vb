@@ -1264,7 +1264,7 @@ Module modUpdate
             If Nodo_Reboot Then
               Sleep(My.Settings.REBOOTWAIT)
             End If
-            If ScadaObject.GetUpdateAbortionCause() <> UploadAbortCause.NoCause AndAlso
+            If ScadaObject.GetUpdateAbortionCause() <> AbortCause.fwupdAbortCauseNone AndAlso
             nstrmupdate > 0 Then
               PrettyMessageBox(m_controlParent, My.Resources.sPowerDownRack, My.Resources.sTooltipFWUpgrade, MessageBoxButtons.OK, MessageBoxIcon.Stop)
             End If

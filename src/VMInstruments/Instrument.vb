@@ -643,6 +643,15 @@ Public Class Instrument
         End Get
     End Property
 
+    Default Public Property EEVersion(ForceRead As Boolean) As String
+        Get
+            Return EE_Ver(ForceRead)
+        End Get
+        Set(ByVal value As String)
+            EE_Ver = value
+        End Set
+    End Property
+
     Public Property EE_Ver(Optional ForceRead As Boolean = False) As String
         Get
             Dim Value(2) As Byte

@@ -345,7 +345,7 @@ Public Class Instruments
         Get
             ' An index past the end returns Nothing; a negative index is not checked.
             If index < Devices.Count Then
-                Return Devices(index)
+                Return Devices()(index)
             Else
                 Return Nothing
             End If
@@ -527,6 +527,7 @@ Public Class Instruments
     End Sub
     Public Sub ResetCollections()
         CreateCollection()
+        m_Devices.Clear()
         m_SelS = New SortedList(Of Integer, Instrument)
         m_BckS = New List(Of Instrument)
         m_FilS = New SortedList(Of String, Instrument)

@@ -1,0 +1,17 @@
+Imports CymeLio
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class StartTests
+    <Fact>
+    Public Sub InitAppThenMainFormLoads()
+        TestEnv.Start()
+        Dim frm As frmMain = CymeLio.My.MyProject.Forms.frmMain
+        frm.Show()
+        Application.DoEvents()
+        Assert.Equal(5, frm.lstStrums.Columns.Count)
+        Assert.True(frm.lstStrums.CheckBoxes)
+        Assert.NotNull(frm.cmdF1.Image)
+        Assert.Equal(g_Caption, frm.Text)
+    End Sub
+End Class

@@ -1,0 +1,8 @@
+#!/usr/bin/env bash
+# Builds the program, its stand-ins and the tests, then runs the tests under Mono and Xvfb.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all MONO_REGISTRY_PATH="$PWD/stubs/registry"
+dotnet build stubs/VMSim/VMSim.vbproj -nologo -v q
+dotnet build tests/CymeLio.Tests/CymeLio.Tests.vbproj -nologo -v q
+xvfb-run -a dotnet test tests/CymeLio.Tests/CymeLio.Tests.vbproj --no-build -nologo
