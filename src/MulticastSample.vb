@@ -443,7 +443,7 @@ Friend Class MulticastSample
                         Next
 
                         bDevName = encoder.GetBytes(Param.device_name)
-                        Array.Copy(bDevName, 0, mcastEndpoint_Send(i).dataBuffer, index, bDevName.Length - 1)
+                        Array.Copy(bDevName, 0, mcastEndpoint_Send(i).dataBuffer, index, bDevName.Length)
 
                         Beep()
                         sendcount = mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)

@@ -802,7 +802,7 @@ Public Class VMSystem
             ackres = Me.ScadaDataExchange(tcp, cmdbuf, btmp, ReceiveTimeOut, True)
 
             If ackres = eBck_Result.OK Then
-                If (ackres = 0) AndAlso CType(tcp.Client.RemoteEndPoint, System.Net.IPEndPoint).Port = Me.HostPort Then
+                If (ackres = 0) Then
                     hmicode = btmp(1)
                 Else
                     m_IsUnplug_S = True
@@ -1019,7 +1019,7 @@ Public Class VMSystem
         Dim bBuff() As Byte
         Dim buff() As Byte = {}
 
-        Dim ackres As eBck_Result
+        Dim ackres As eBck_Result = eBck_Result.ScadaUnplug
 
         Try
 
@@ -1054,6 +1054,7 @@ Public Class VMSystem
                 Catch ex As Exception
                     LogEvent(ex, "")
                     DebugAssert(Nothing)
+                    ackres = eBck_Result.BadMsg
 
                 Finally
                     m_tcpClient.Client.Blocking = False
@@ -1561,7 +1562,7 @@ Public Class VMSystem
 
     Public Shared Function ScadaSelPolling(tcp As TcpClient, ByRef iPollMsk As UInt32) As eBck_Result
 
-        Dim ackres As eBck_Result
+        Dim ackres As eBck_Result = eBck_Result.ScadaUnplug
         If (tcp.Connected) Then
 
             Dim bTmpCmd(4) As Byte

@@ -135,6 +135,102 @@ Public Class frmMain
         End If
     End Sub
 
+    Private Sub cmdF3_Click(sender As Object, e As EventArgs) Handles cmdF3.Click
+        If Not BackupSelected() Then
+            PrettyMessageBox(Me, My.Resources.sBackupKO, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End If
+        Using dlg As New SaveFileDialog
+            dlg.Filter = If(cVMSys.SystemType = eSystemType.VM15, My.Resources.sBackupFileDialogFilterVM15, My.Resources.sBackupFileDialogFilterVM25)
+            dlg.InitialDirectory = Application.StartupPath & My.Settings.FOLDER_BACKUP
+            If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
+            If cDevsStrums.SaveBckFile(dlg.FileName) Then
+                PrettyMessageBox(Me, My.Resources.sBackupSavedOk & vbCrLf & dlg.FileName, Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Else
+                PrettyMessageBox(Me, My.Resources.sBackupFileKo, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reads the memory of each checked instrument, one at a time; True when every read succeeded.
+    ''' </summary>
+    Friend Function BackupSelected() As Boolean
+        FillSelectedStrums()
+        SetCommandsForOp(eBck_Action.eBck_Backup)
+        ResetAbort()
+        Dim bOk As Boolean = cDevsStrums.SelectedStrums.Count > 0
+        For Each I As Instrument In cDevsStrums.SelectedStrums.Values
+            I.Bck_Backup()
+            WaitAction(I)
+            bOk = bOk AndAlso I.Bck_Valid
+            If ReqAbort Then Exit For
+        Next
+        SetCommandsForOp(eBck_Action.eBck_Idle)
+        Return bOk AndAlso Not ReqAbort
+    End Function
+
+    Private Sub WaitAction(ByVal I As Instrument)
+        Do While I.ActionBusy
+            GUIUtils.Sleep(50)
+        Loop
+        Application.DoEvents()
+    End Sub
+
+    Private Sub cmdF4_Click(sender As Object, e As EventArgs) Handles cmdF4.Click
+        Using dlg As New OpenFileDialog
+            dlg.Filter = If(cVMSys.SystemType = eSystemType.VM15, My.Resources.sLoadBckFileDialogFilterVM15, My.Resources.sLoadBckFileDialogFilterVM25)
+            dlg.InitialDirectory = Application.StartupPath & My.Settings.FOLDER_BACKUP
+            If dlg.ShowDialog(Me) = DialogResult.OK Then RestoreFromFile(dlg.FileName)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Restores the checked instruments from the file: frmRestore pairs them with the file's entries;
+    ''' each device is read, merged with its entry, written and verified.
+    ''' </summary>
+    Friend Function RestoreFromFile(ByVal sPath As String) As Boolean
+        Dim results As New SortedList(Of Instrument, Instrument)
+        Dim err As ePFM_Result = ePFM_Result.PFM_OK
+        If Not cDevsStrums.RestoreSelection(sPath, lstStrums.CheckedItems, results, err) Then
+            If err <> ePFM_Result.PFM_OK Then PrettyMessageBox(Me, My.Resources.sErrorFileVersion & " (" & err.ToString & ")", Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        End If
+        SetCommandsForOp(eBck_Action.eBck_Restore)
+        ResetAbort()
+        Dim bOk As Boolean = results.Count > 0
+        For Each pair As KeyValuePair(Of Instrument, Instrument) In results
+            Dim cSel As Instrument = pair.Key
+            If pair.Value Is Nothing Then Continue For
+            cSel.Bck_Backup()
+            WaitAction(cSel)
+            If Not cSel.Bck_Valid OrElse Not cDevsStrums.MergeBckFile(sPath, cSel, pair.Value) Then
+                SetRowStatus(cSel, My.Resources.sMergeError, Color.Red)
+                bOk = False
+                Continue For
+            End If
+            cSel.Bck_Restore(eBck_RestoreMode.eBck_Md_All)
+            WaitAction(cSel)
+            If cSel.GetLastError <> eBck_Result.OK Then
+                bOk = False
+                Continue For
+            End If
+            cSel.Bck_Backup(True)
+            WaitAction(cSel)
+            Dim errAdr As Integer
+            If cSel.Bck_Verify(errAdr) = eBck_Result.OK Then
+                SetRowStatus(cSel, My.Resources.sRestoreOk, Color.Green)
+            Else
+                SetRowStatus(cSel, My.Resources.sVerifyErrorMsg & " 0x" & errAdr.ToString("X4"), Color.Red)
+                bOk = False
+            End If
+            If ReqAbort Then Exit For
+        Next
+        SetCommandsForOp(eBck_Action.eBck_Idle)
+        PrettyMessageBox(Me, If(bOk, My.Resources.sRestoreOk, My.Resources.sRestoreNotOk), Text, MessageBoxButtons.OK, If(bOk, MessageBoxIcon.Information, MessageBoxIcon.Warning))
+        Return bOk
+    End Function
+
     Private Sub cmdF5_Click(sender As Object, e As EventArgs) Handles cmdF5.Click
         FillSelectedStrums()
         SetCommandsForOp(eBck_Action.eBck_Update)
@@ -177,6 +273,10 @@ Public Class frmMain
         Else
             PrettyMessageBox(Me, sInfo, My.Resources.sTooltipInfo, MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
+    End Sub
+
+    Private Sub cmdF6_Click(sender As Object, e As EventArgs) Handles cmdF6.Click
+        modViewer.Viewer(cVMSys.SystemType, Me)
     End Sub
 #End Region
 
@@ -302,7 +402,7 @@ Public Class frmMain
             Case eInstrEvt.DevProgressReadWrite
                 Dim p As EventProgressArgs = sMsg
                 SetRowStatus(cStrum, String.Format("{0:0} %", p.Progress * 100), SystemColors.ControlText)
-            Case eInstrEvt.DevStopBackup, eInstrEvt.DevStopVerify
+            Case eInstrEvt.DevStopBackup
                 If CType(sMsg, eBck_Result) = eBck_Result.OK Then
                     SetRowStatus(cStrum, My.Resources.sBackupOk, Color.Green)
                 Else

@@ -62,7 +62,7 @@ Public Class frmRestore
     Private Sub frmRestore_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.F1
-                If cmdF1.Enabled Then cmdF1_Click(sender, Nothing)
+                If cmdF1.Enabled Then cmdF1.PerformClick()
             Case Keys.F2
                 If cmdF2.Enabled Then cmdF2_Click(sender, Nothing)
             Case Keys.F3

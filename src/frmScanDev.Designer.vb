@@ -57,7 +57,7 @@ Partial Class frmScanDev
         Me.Label2 = New System.Windows.Forms.Label()
         Me.lblIP_Addr = New System.Windows.Forms.Label()
         Me.ckboxIPAddr = New System.Windows.Forms.CheckedListBox()
-        Me.lstDev = New CustDrawListViews.ctrlCustomListCheck()
+        Me.lstDev = New CymeLio.ctrlCustomListCheck()
         Me.pnlCommands.SuspendLayout()
         Me.pnlKeys.SuspendLayout()
         Me.cntxInstances.SuspendLayout()
@@ -332,7 +332,7 @@ Partial Class frmScanDev
     Friend WithEvents tmrPoll As Timer
     Friend WithEvents pbProgress As wyDay.Controls.Windows7ProgressBar
     Friend WithEvents ttUpdater As ToolTip
-    Friend WithEvents lstDev As CustDrawListViews.ctrlCustomListCheck
+    Friend WithEvents lstDev As CymeLio.ctrlCustomListCheck
     Friend WithEvents MnuDev As ContextMenuStrip
     Friend WithEvents SignalToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents SignalOffStripMenu As ToolStripMenuItem

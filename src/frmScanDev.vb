@@ -116,8 +116,8 @@ Public Class frmScanDev
         If m_bCreated = False Then
 
             Dim a_CAG(1) As String
-            a_CAG(0) = MULTICAST_GROUP_ETH0
-            a_CAG(1) = MULTICAST_GROUP_ETH1
+            a_CAG(0) = cIni.GetString("VMLink", "Group1", MULTICAST_GROUP_ETH0)
+            a_CAG(1) = cIni.GetString("VMLink", "Group2", MULTICAST_GROUP_ETH1)
 
             'di Ascolto
             MC.IP_Bind = m_IP

@@ -119,11 +119,11 @@ Module modViewer
 
             Select Case Path.GetExtension(fname).ToLower
                 Case ".bck", ".bck25"
-                    cVMSys.SystemType = VMInstruments.eSystemType.VM25
+                    cVMSys.SystemType(True) = VMInstruments.eSystemType.VM25
                 Case ".bck15"
-                    cVMSys.SystemType = VMInstruments.eSystemType.VM15
+                    cVMSys.SystemType(True) = VMInstruments.eSystemType.VM15
                 Case Else
-                    cVMSys.SystemType = VMInstruments.eSystemType.UnKnown
+                    cVMSys.SystemType(True) = VMInstruments.eSystemType.UnKnown
             End Select
             'open file header
             If cDevsStrums.GetFileStrumInfo(fname, Result) Then
@@ -185,7 +185,7 @@ Module modViewer
                             Dim memTextEE As IntPtr = Marshal.AllocCoTaskMem(size)
                             If size > strm.Bck_FilBuffer.Length Then
                                 Marshal.Copy(strm.Bck_FilBuffer, 0, memTextEE, strm.Bck_FilBuffer.Length)
-                                FillMemory(New IntPtr(memTextEE.ToInt32 + strm.Bck_FilBuffer.Length), size - strm.Bck_FilBuffer.Length, 0)
+                                FillMemory(IntPtr.Add(memTextEE, strm.Bck_FilBuffer.Length), size - strm.Bck_FilBuffer.Length, 0)
                             ElseIf size <= strm.Bck_FilBuffer.Length Then
                                 Marshal.Copy(strm.Bck_FilBuffer, 0, memTextEE, size)
                             End If
@@ -296,8 +296,6 @@ Module modViewer
                     Next
                 End If
 
-                cVMSys.SystemType(True) = cvmSysLock
-
             Else
                 ' Only a version mismatch gets a message; other header failures end silently.
                 If Result <> VMInstruments.ePFM_Result.PFM_ERRVER Then
@@ -305,6 +303,7 @@ Module modViewer
                     modTaskDialogs.PrettyMessageBox(My.Resources.sErrorFileVersion, "View Backup File", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
             End If
+            cVMSys.SystemType(True) = cvmSysLock
 
         End If
 

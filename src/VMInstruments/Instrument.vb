@@ -692,7 +692,7 @@ Public Class Instrument
                                 m_Vers_ = .Version
                                 m_SystemType = .SystemType
 
-                                m_EE_Sz = .EE_Size
+                                EE_Size = .EE_Size
                                 m_VerEE = .EE_Ver
                             End With
                         Else
@@ -1140,9 +1140,8 @@ Public Class Instrument
     Public Sub Disconnect()
         Try
             If Connected Then
-                ' The mask keeps the other instruments' bits: PollMask 0111b with EnableMask 0010b
-                ' gives 0101b.
-                VMSystem.StopPolling(Not EnableMask And cVMSys.PollMask, False)
+                ' The other instruments' bits stay: PollMask 0111b with EnableMask 0010b gives 0101b.
+                VMSystem.StopPolling(EnableMask, False)
                 m_VmConn.Close()
                 LogEvent(String.Format("Disconnect Device: {0}", Description), EventLogEntryType.Information)
             End If
@@ -1174,7 +1173,7 @@ Public Class Instrument
     ''' marshal to the UI thread.
     ''' </summary>
     Private Sub thBakcupDevice(ByVal Verify As Boolean)
-        Dim nADr, nLen As UInt32
+        Dim nADr As Long, nLen As UInt32
         Dim Buff() As Byte = {}
         Dim nStp As UInt32 = 128
         ReDim Buff(nStp - 1)

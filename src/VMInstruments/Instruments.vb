@@ -113,6 +113,7 @@ Public Class Instruments
             End If
             If eAck = eBck_Result.OK Then
                 For Retry = 1 To RETRY_CLIENT
+                    bMyErr = False
                     Try
                         Select Case Type
                         Case eClientType.None
@@ -1477,11 +1478,11 @@ ExecuteStream:
                 LogEvent(String.Format("Restore Instrument {0}-{1} with EEprom Version {2}", cSel.Description, cSel.Num, cSel(False)), EventLogEntryType.Information)
 
                 ' Versions above 0x7FFF are stored as the low byte of their negative: 0xFFFE gives
-                ' 2. At or below 0x7FFF, CByte throws when the version exceeds 255.
+                ' 2. At or below 0x7FFF, the low byte of the version.
                 If cSel.SwVer > &H7FFFUS Then
                     stDat_Hd.SwVer = CByte(-cSel.SwVer And &HFF)
                 Else
-                    stDat_Hd.SwVer = CByte(cSel.SwVer)
+                    stDat_Hd.SwVer = CByte(cSel.SwVer And &HFF)
                 End If
 
                 ' The memory version "X-n" splits into its character code and number: "A-3" gives
@@ -1490,7 +1491,7 @@ ExecuteStream:
                 stDat_Hd.EEver = CByte(Val(Mid(cSel(False), 3, cSel(False).Length - 2)))
                 ' Both native buffers use this size. The device backup must be at least this long,
                 ' or the merge is refused as BADSIZE.
-                iEEPrgBcksize = modGenerale.GetEEPromSize(cSel.Type, CByte(cSel.SwVer), cSel(False), cSel.EE_SizeDefault)
+                iEEPrgBcksize = modGenerale.GetEEPromSize(cSel.Type, stDat_Hd.SwVer, cSel(False), cSel.EE_SizeDefault)
                 pBuff = Runtime.InteropServices.Marshal.AllocCoTaskMem(iEEPrgBcksize)
                 stDat_Hd.DataLen = iEEPrgBcksize
                 If cSel.Bck_BckBuffer.Length < stDat_Hd.DataLen Then
@@ -1504,7 +1505,7 @@ ExecuteStream:
                 If Not bError Then
                     Try
                         stDat_Hd.pEE = pBuff
-                        stEE_Hd.SwVer = CByte(cBck.SwVer)
+                        stEE_Hd.SwVer = CByte(cBck.SwVer And &HFF)
                         stEE_Hd.EEid = Asc(Mid(cBck(False), 1, 1))
                         stEE_Hd.EEver = CByte(Val(Mid(cBck(False), 3, cBck(False).Length - 2)))
 
@@ -1554,13 +1555,13 @@ ExecuteStream:
                             ' ReDim Preserve below makes a new array, so Bck_FilBuffer keeps its
                             ' length.
                             cSel.Bck_RstBuffer = cBck.Bck_FilBuffer
-                            If cBck.Type <> InstrType.PC AndAlso cBck.EE_Size < cBck.Bck_RstBuffer.Length Then
+                            If cBck.Type <> InstrType.PC AndAlso cBck.EE_Size < cSel.Bck_RstBuffer.Length Then
                                 ReDim Preserve cBck.Bck_RstBuffer(cBck.EE_Size - 1)
                                 ReDim Preserve cSel.Bck_RstBuffer(cSel.EE_Size - 1)
 
                             ElseIf cBck.Type <> InstrType.PC Then
                                 ReDim Preserve cBck.Bck_RstBuffer(cBck.Bck_RstBuffer.Length - 1)
-                                ReDim Preserve cSel.Bck_RstBuffer(cBck.Bck_RstBuffer.Length - 1)
+                                ReDim Preserve cSel.Bck_RstBuffer(cSel.Bck_RstBuffer.Length - 1)
                             End If
                             LogEvent(String.Format("Merge Restore Failed."), EventLogEntryType.Error)
                             bError = True

@@ -5,10 +5,7 @@ Imports CymeLio
 Public Class StartTests
     <Fact>
     Public Sub InitAppThenMainFormLoads()
-        TestEnv.Start()
-        Dim frm As frmMain = CymeLio.My.MyProject.Forms.frmMain
-        frm.Show()
-        Application.DoEvents()
+        Dim frm As frmMain = TestEnv.MainForm()
         Assert.Equal(5, frm.lstStrums.Columns.Count)
         Assert.True(frm.lstStrums.CheckBoxes)
         Assert.NotNull(frm.cmdF1.Image)
