@@ -133,7 +133,10 @@ Public Class Firmware
 
     Private Sub SplitRequisite(Requisite As String, Operatore As String)
         Dim str As String = ""
-        If Requisite = "" Then Exit Sub
+        If Requisite = "" Then
+            If Operatore.Trim <> "" Then m_Requisites.Add(Operatore.Trim())
+            Exit Sub
+        End If
         ' The variable name is the text before the first '>', '<' or '='; "FW>=1.2" registers
         ' "FW".
         For Each I2 In Requisite
@@ -237,9 +240,11 @@ Public Class Firmware
             For i = 0 To Requisites.Count - 1
                 Dim str As String = Requisites.Item(i)
                 If str = "(" Then
-                    Dim par2 As Integer = i
-                    For index = i + 1 To Requisites.Count - 1 'cerco l'ultima parentesi chiusa
-                        If Requisites.Item(index) = ")" Then par2 = index
+                    Dim par2 As Integer = i, depth As Integer = 0
+                    For index = i To Requisites.Count - 1 'the matching ")"
+                        If Requisites.Item(index) = "(" Then depth += 1
+                        If Requisites.Item(index) = ")" Then depth -= 1
+                        If depth = 0 Then par2 = index : Exit For
                     Next
 
                     ' A "(" with no ")" after it is skipped, and the tokens that follow are
@@ -457,7 +462,7 @@ Public Class Firmware
 
         Dim sectionNum As Integer = -1
         Dim sectionCount As Integer = modUpdate.ScadaObject.SectionsCount()
-        For i = 0 To sectionCount
+        For i = 0 To sectionCount - 1
             Dim sectionAddress As UInt32
             Dim sectionLength As UInt32
             If modUpdate.ScadaObject.GetSectionInfo(i, sectionAddress, sectionLength) = SectionName Then

@@ -36,9 +36,10 @@ Public Class frmMain
         m_ListBottom = lstStrums.Bottom
         Dim imgs As eHMI_Img() = {eHMI_Img.Srv_Connect, eHMI_Img.Srv_KO, eHMI_Img.Srv_Backup, eHMI_Img.Srv_Restore, eHMI_Img.Srv_Fw_Up,
                                   eHMI_Img.Srv_Viewer, eHMI_Img.Srv_Find, eHMI_Img.Srv_Setup, eHMI_Img.Srv_User, eHMI_Img.Srv_Information}
+        Dim captions As String() = {"Connect", "Abort", "Backup", "Restore", "Update", "Viewer", "VMLink", "Setup", "Login", "Info"}
         For i As Integer = 0 To imgs.Length - 1
             Dim cmd As Control = pnlCommands.Controls("cmdF" & (i + 1))
-            cmd.Text = String.Empty
+            cmd.Text = captions(i)
             ConfigureObject(g_cTT, cmd, imgs(i), "", False, g_ShowToolTips)
         Next
         DpyUserModeInfo(lblUser)
@@ -93,6 +94,7 @@ Public Class frmMain
         Dim idle As Boolean = (m_Op = eBck_Action.eBck_Idle)
         Dim connected As Boolean = idle AndAlso cVMSys.IsConnected
         ConfigureObject(g_cTT, cmdF1, If(connected, eHMI_Img.Srv_Disconnect, eHMI_Img.Srv_Connect), "", False, g_ShowToolTips)
+        cmdF1.Text = If(connected, "Disconnect", "Connect")
         cmdF1.Enabled = idle
         cmdF2.Enabled = Not idle
         cmdF3.Enabled = connected AndAlso lstStrums.CheckedItems.Count > 0
@@ -277,6 +279,11 @@ Public Class frmMain
 
     Private Sub cmdF6_Click(sender As Object, e As EventArgs) Handles cmdF6.Click
         modViewer.Viewer(cVMSys.SystemType, Me)
+    End Sub
+
+    ' The default instance is kept between searches, and with it the sockets its New opened.
+    Private Sub cmdF7_Click(sender As Object, e As EventArgs) Handles cmdF7.Click
+        frmScanDev.ShowDialog(Me)
     End Sub
 #End Region
 

@@ -102,13 +102,13 @@ Public Class frmUpdater
         End Get
     End Property
     ''' <summary>
-    ''' Returns the group's Tag, which Load sets to the key of the first firmware that opened the
-    ''' group. Returns "" when no row is selected.
+    ''' The instrument (Sigla, e.g. "MN") of the selected row's firmware. Returns "" when no row is
+    ''' selected.
     ''' </summary>
     Private ReadOnly Property SelectedInstrumentName As String
         Get
             If lstStrums.SelectedIndices.Count > 0 Then
-                Return lstStrums.SelectedItems(0).Group.Tag
+                Return CType(lstStrums.SelectedItems(0).Tag, FwSelected).Fw.Instrument
 
             End If
             Return ""
@@ -202,6 +202,9 @@ Public Class frmUpdater
         ConfigureObject(g_cTT2, cmdF1, eHMI_Img.ImgUpdate, "", False, g_ShowToolTips)
         ConfigureObject(g_cTT2, cmdF2, eHMI_Img.ImgCancel, "", False, g_ShowToolTips)
         ConfigureObject(g_cTT2, cmdF8, eHMI_Img.ImgKey, "", False, g_ShowToolTips)
+        ConfigureObject(g_cTT2, cmdF7, eHMI_Img.Srv_UsbKey, "", False, g_ShowToolTips)
+        ' Enabled by lstStrums_ItemSelectionChanged for a row of a MakeUsbKey instrument.
+        cmdF7.Enabled = False
 
         ' A non-supervisor can never keep downgrading enabled, even after a re-run of Load.
         If Not IsSupervisor Then
@@ -245,7 +248,7 @@ Public Class frmUpdater
                     End Select
                     If c.Sigla = Fw.Instrument Then
                         If bOkType Then
-                            If Not (c.Sigla = "PA" AndAlso c.Sigla = "VL") OrElse (c.Display = Fw.Display _
+                            If Not (c.Sigla = "PA" OrElse c.Sigla = "VL") OrElse (c.Display = Fw.Display _
                                                                                      Or Fw.Display = VMInstruments.eDeviceType.UnKnown _
                                                                                      Or (Fw.Display = VMInstruments.eDeviceType.IMX6 And c.isIMX6) _
                                                                                      Or (Fw.Display = VMInstruments.eDeviceType.ALL And Not c.Display = VMInstruments.eDeviceType.IMX6)) Then
@@ -489,7 +492,7 @@ Public Class frmUpdater
     End Sub
 
     ''' <summary>
-    ''' KeyPreview is on, so F-keys reach the form whatever control has focus. F3 to F7 are ignored.
+    ''' KeyPreview is on, so F-keys reach the form whatever control has focus. F3 to F6 are ignored.
     ''' </summary>
     Private Sub frmUpdater_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
@@ -502,6 +505,7 @@ Public Class frmUpdater
             Case Keys.F5
             Case Keys.F6
             Case Keys.F7
+                cmdF7.PerformClick()
             Case Keys.F8
                 cmdF8.PerformClick()
         End Select
@@ -624,6 +628,26 @@ Public Class frmUpdater
 
     Private Sub lstStrums_ItemSelectionChanged(sender As Object, e As ListViewItemSelectionChangedEventArgs) Handles lstStrums.ItemSelectionChanged
         cmdF6.Enabled = ReflashWizard.IsInstrumentSupported(SelectedInstrumentName)
+        cmdF7.Enabled = MakeUsbKey.SupportedInstruments.Contains(SelectedInstrumentName)
+    End Sub
+
+    ''' <summary>
+    ''' A menu of the removable USB drives; only FAT ones can be chosen. A choice writes the selected
+    ''' row's firmware onto that drive (OnDriveSelected).
+    ''' </summary>
+    Private Sub cmdF7_Click(sender As Object, e As EventArgs) Handles cmdF7.Click
+        Dim disks As SortedDictionary(Of String, DiskUtils.cUSBKey) = DiskUtils.RemovableFatUSBDisks
+        If disks.Count = 0 Then
+            PrettyMessageBox(Me, My.Resources.sUsbKeyNotFound, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+        Dim mnu As New ContextMenuStrip
+        For Each d As KeyValuePair(Of String, DiskUtils.cUSBKey) In disks
+            Dim itm As ToolStripItem = mnu.Items.Add(String.Format("{0} [{1}] {2}", d.Key, d.Value.Label, d.Value.Type), Nothing, AddressOf OnDriveSelected)
+            itm.Tag = d.Key
+            itm.Enabled = d.Value.OK
+        Next
+        mnu.Show(cmdF7, New Point(0, 0), ToolStripDropDownDirection.AboveRight)
     End Sub
 
     Private Sub tmrPoll_Tick(sender As Object, e As EventArgs) Handles tmrPoll.Tick
@@ -697,12 +721,12 @@ Public Class frmUpdater
     End Sub
 
     ''' <summary>
-    ''' Needs a selected row, since SelectedIndices(0) throws when nothing is selected. Its index is
-    ''' used directly into AvailableFirmwares.
+    ''' Needs a selected row, since SelectedItems(0) throws when nothing is selected. Its firmware
+    ''' is written onto the drive of the menu item.
     ''' </summary>
     Public Sub OnDriveSelected(sender As Object, e As EventArgs)
         Dim curDrive As String = DirectCast(sender, ToolStripItem).Tag.ToString
-        Dim curFw As Firmware = AvailableFirmwares(Me.lstStrums.SelectedIndices(0))
+        Dim curFw As Firmware = CType(Me.lstStrums.SelectedItems(0).Tag, FwSelected).Fw
         Dim wasCtrlEnabled As Boolean = cmdF1.Enabled
         Dim wasCancelEnabled As Boolean = cmdF2.Enabled
         Dim wasCmdF6Enabled As Boolean = cmdF6.Enabled

@@ -27,9 +27,6 @@ Public Module modTaskDialogs
             frm.MaximizeBox = False
             frm.ShowInTaskbar = (owner Is Nothing)
             frm.StartPosition = If(owner Is Nothing, FormStartPosition.CenterScreen, FormStartPosition.CenterParent)
-            frm.AutoSize = True
-            frm.AutoSizeMode = AutoSizeMode.GrowAndShrink
-            frm.Padding = New Padding(12)
             pic.SizeMode = PictureBoxSizeMode.AutoSize
             pic.Location = New Point(12, 12)
             Select Case icon
@@ -44,8 +41,6 @@ Public Module modTaskDialogs
             lbl.Location = New Point(If(pic.Image Is Nothing, 12, 60), 16)
             pnl.AutoSize = True
             pnl.FlowDirection = FlowDirection.RightToLeft
-            pnl.Location = New Point(12, Math.Max(lbl.PreferredHeight, 32) + 32)
-            pnl.MinimumSize = New Size(lbl.Left + lbl.PreferredWidth - 12, 0)
             Dim results As DialogResult()
             Select Case buttons
                 Case MessageBoxButtons.OKCancel : results = {DialogResult.OK, DialogResult.Cancel}
@@ -63,6 +58,9 @@ Public Module modTaskDialogs
             btns.Reverse()
             pnl.Controls.AddRange(btns.ToArray)
             btns.Reverse()
+            Dim width As Integer = Math.Max(lbl.Left + lbl.PreferredWidth, pnl.PreferredSize.Width + 12) + 12
+            pnl.Location = New Point(width - pnl.PreferredSize.Width - 12, Math.Max(lbl.PreferredHeight, 32) + 28)
+            frm.ClientSize = New Size(width, pnl.Top + pnl.PreferredSize.Height + 12)
             frm.Controls.AddRange(New Control() {pic, lbl, pnl})
             frm.AcceptButton = btns(0)
             If results.Contains(DialogResult.Cancel) Then frm.CancelButton = btns(results.ToList.IndexOf(DialogResult.Cancel))

@@ -192,8 +192,9 @@ Module modUpdate
     Dialog.FilterIndex = Integer.Parse(regKey.GetValue("FilterSelected", 1).ToString)
     Dim result = Dialog.ShowDialog
     If result <> vbCancel Then
-      SetLastDirectoryFolder("UPDATE", System.IO.Path.GetFullPath(Dialog.FileName))
+      ' Written before SetLastDirectoryFolder closes the same key, which under Mono ends this handle too.
       regKey.SetValue("FilterSelected", Dialog.FilterIndex)
+      SetLastDirectoryFolder("UPDATE", System.IO.Path.GetFullPath(Dialog.FileName))
       LogEvent(String.Format("Version IonicZip v{0}", ZipFile.LibraryVersion.ToString), EventLogEntryType.Information)
     End If
     Return result
@@ -215,17 +216,19 @@ Module modUpdate
     Dim applyRestriction As Boolean
 
     Dim idMask As FirmwareIds = fw.FirmwareId
+    Dim fwVer As New DeviceVersion(fw.Version)
     Select Case idMask
       Case FirmwareIds.MainFirmware, FirmwareIds.Alt1Firmware, FirmwareIds.MainSoftware
         ' A device in bootloader mode is always queued for these IDs, whatever its version.
-        ret = (AllowDownversioning Or (fw.ForceDowngrade And I.Version(False) > fw.Version) OrElse fw.ForceUpdate OrElse I.Version(False) < fw.Version) OrElse I.IsBootloader
+        Dim cur As New DeviceVersion(I.Version(False))
+        ret = (AllowDownversioning Or (fw.ForceDowngrade And cur > fwVer) OrElse fw.ForceUpdate OrElse cur < fwVer) OrElse I.IsBootloader
         applyRestriction = I.Version(False) = fw.Version
       Case FirmwareIds.FPGA
         ' The numeric FPGA comparison is only made when the device reports an FPGA version.
-        ret = (AllowDownversioning Or (fw.ForceDowngrade And I.FPGAVersion > fw.Version) OrElse fw.ForceUpdate OrElse (I.FPGAVersion <> "" AndAlso CInt(I.FPGAVersion) < CInt(fw.Version))) OrElse I.IsBootloader
+        ret = (AllowDownversioning Or (fw.ForceDowngrade And New DeviceVersion(I.FPGAVersion) > fwVer) OrElse fw.ForceUpdate OrElse (I.FPGAVersion <> "" AndAlso CInt(I.FPGAVersion) < CInt(fw.Version))) OrElse I.IsBootloader
         applyRestriction = I.FPGAVersion = fw.Version
       Case FirmwareIds.Bootloader
-        ret = (AllowDownversioning Or (fw.ForceDowngrade And I.BootloaderVersion > fw.Version) OrElse fw.ForceUpdate OrElse I.BootloaderVersion <> "")
+        ret = (AllowDownversioning Or (fw.ForceDowngrade And New DeviceVersion(I.BootloaderVersion) > fwVer) OrElse fw.ForceUpdate OrElse I.BootloaderVersion <> "")
         applyRestriction = I.BootloaderVersion = fw.Version And IsSupervisor
       Case Else
         ret = True
@@ -369,19 +372,22 @@ Module modUpdate
 
   Public Function UpdateFirmware() As System.Windows.Forms.DialogResult
     Dim oFolder As New System.Windows.Forms.OpenFileDialog()
-    Dim fname As String = ""
 
+    Dim DlgRes = OpenUpdateDialog(oFolder, True, cVMSys.SystemType, My.Settings.FOLDER_UPDATE)
+    If DlgRes = vbCancel Then Return DlgRes
+    Return UpdateFirmware(oFolder.FileName)
+  End Function
+
+  ''' <summary>
+  ''' The update from the package file fname: the firmware selection dialog, then the run.
+  ''' </summary>
+  Public Function UpdateFirmware(ByVal fname As String) As System.Windows.Forms.DialogResult
     ResetAbort()
 
     InitScadaSoap()
 
-    Dim DlgRes = OpenUpdateDialog(oFolder, True, cVMSys.SystemType, My.Settings.FOLDER_UPDATE)
-    If DlgRes = vbCancel Then Return DlgRes
-
     Dim DlgResult As DialogResult
     Dim dlgFirmwareSelector As New frmUpdater()
-
-    fname = oFolder.FileName
 
     ' Any result other than OK or Cancel reloads the package and shows the selector again.
     Do
@@ -663,12 +669,13 @@ Module modUpdate
     scada.UpdateAbortReset()
     AbortByUser_Pending = False
     m_Error = eUpdateError.None
-    ' StopUpdate disposes the timer, so each run needs a new one. Assigning a new object to the
+    ' StopUpdate disposes the timers, so each run needs new ones. Assigning a new object to a
     ' WithEvents field rewires the Handles clause to it.
     If tmr_update_statemachine IsNot Nothing Then
       tmr_update_statemachine.Dispose()
     End If
     tmr_update_statemachine = New ClassTimerThreading(m_controlParent)
+    tmr_abort = New ClassTimerThreading(m_controlParent)
     tmr_update_statemachine.Interval = POLL_INTERVAL
     m_InExecution = False
     tmr_update_statemachine.Enabled = True
@@ -765,7 +772,7 @@ Module modUpdate
     Dim timeout As DateTime = Now
     Dim starterror As Boolean = True
 
-    If up.Instrument.Type = InstrType.PA Or up.Instrument.Type = InstrType.VL _
+    If (up.Instrument.Type = InstrType.PA Or up.Instrument.Type = InstrType.VL) _
                                                                       AndAlso up.Instrument.RunsScada Then 'SCADA CASE
 
       m_KilledScada = True
@@ -865,7 +872,7 @@ Module modUpdate
         End If
       Else
 
-        If uptmp IsNot Nothing AndAlso (uptmp.Instrument.Sigla = "PA" Or uptmp.Instrument.Sigla = "VL") And Not uptmp.Instrument.RunsScada Then
+        If uptmp IsNot Nothing AndAlso (uptmp.Instrument.Sigla = "PA" Or uptmp.Instrument.Sigla = "VL") AndAlso Not uptmp.Instrument.RunsScada Then
           Beep()
         End If
       End If
@@ -930,7 +937,7 @@ Module modUpdate
           End If
 
 
-          If uptmp.Instrument.Sigla = "PA" Or uptmp.Instrument.Sigla = "VL" _
+          If (uptmp.Instrument.Sigla = "PA" Or uptmp.Instrument.Sigla = "VL") _
             AndAlso Not uptmp.Instrument.RunsScada Then
 
             m_KilledScada = False
@@ -1192,7 +1199,7 @@ Module modUpdate
 
           Try
             'Se scada non è raggiungibile l'eccezione è gestita da TRY
-            UpdateProcesses.ForEach(Function(a) IIf(Not (a.Instrument.IsClient) And a.Started, cVMSys.StartPolling(a.Instrument.EnableMask, False), Nothing))
+            UpdateProcesses.ForEach(Sub(a) If Not (a.Instrument.IsClient) And a.Started Then cVMSys.StartPolling(a.Instrument.EnableMask, False))
             Dim timer As Integer
             If scada.GetUpdateState() <> ScadaSvc.UploadState.Aborted Then
               ' Waits up to 6 s (timer 0..5) for every successful MainSoftware process to report

@@ -63,6 +63,18 @@ Module modViewer
         Return String.Join("_", name.Split(Path.GetInvalidFileNameChars()))
     End Function
 
+    ''' <summary>
+    ''' Opens the file in the viewer of its type. On Linux, Mono's shell execute of a document
+    ''' finds xdg-open but does not start it, so xdg-open is started directly.
+    ''' </summary>
+    Friend Sub ShellOpen(ByVal sFile As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & sFile & """")
+        Else
+            Process.Start(New ProcessStartInfo() With {.FileName = sFile, .UseShellExecute = True, .Verb = "open"})
+        End If
+    End Sub
+
     Public Sub Viewer(ByVal SystemType As VMInstruments.eSystemType, Optional ByVal Frm As Form = Nothing)
         Dim fd1 As New OpenFileDialog()
         Dim fname As String
@@ -161,12 +173,7 @@ Module modViewer
 
                             End Using
 
-                            Dim procStartInfo = New ProcessStartInfo() With {
-                                    .FileName = TestoXML,
-                                    .UseShellExecute = True,
-                                    .Verb = "open"
-                                }
-                            System.Diagnostics.Process.Start(procStartInfo)
+                            ShellOpen(TestoXML)
                         Else
                             ' The size is a UInt16, so it can never exceed 65535.
                             Dim size As UInt16 = GetEEPromSize(strm.Type, strm.SwVer, strm(False), &H2000)
@@ -204,7 +211,7 @@ Module modViewer
                                 If getFolder(TempFolder) <> "" Then
                                     ' For backup "site.bck" and key "E1", the output is
                                     ' TempFolder\site_E1.txt.
-                                    Dim sFileOut As String = String.Format("{0}\{1}_{2}.txt", TempFolder, Path.GetFileNameWithoutExtension(fname), ToFileNamePart(strm.Key.ToString()))
+                                    Dim sFileOut As String = Path.Combine(TempFolder, String.Format("{0}_{1}.txt", Path.GetFileNameWithoutExtension(fname), ToFileNamePart(strm.Key.ToString())))
                                     Dim sFileDesc As String = "tmp"
                                     Dim _nodeFile As String = String.Format("{0}\{1}.txt", My.Application.Info.DirectoryPath, sFileDesc)
 
@@ -259,7 +266,7 @@ Module modViewer
 
                                     If nf = 0 Then
                                         If ForceTmpFile Then
-                                            Process.Start(sFileOut)
+                                            ShellOpen(sFileOut)
                                         End If
                                     Else
                                         ' The shown code is 1 when the NoOpen call failed, 2 when

@@ -8,8 +8,14 @@ PORT=${PORT:-4000}
 dotnet build stubs/VMSim/VMSim.vbproj -nologo -v q
 dotnet build src/CymeLio.vbproj -nologo -v q
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$PWD/stubs/registry"
+# The USB key of the WMI stand-in (stubs/System.Management): a folder.
+export CYMELIO_USBKEY=${CYMELIO_USBKEY:-/tmp/cymelio-usbkey}
+mkdir -p "$CYMELIO_USBKEY"
 out=src/bin/Debug/net48
 [ -f $out/CymeLio.ini ] || printf '[Settings]\nTCP/IP=127.0.0.1\nPort=%s\n' "$PORT" > $out/CymeLio.ini
+# The VMLink search's groups: VMSim's VMLink stand-in on 127.<PORT/256>.<PORT%256>.2.
+vml=127.$((PORT>>8)).$((PORT&255)).2
+grep -q '^\[VMLink\]' $out/CymeLio.ini || printf '[VMLink]\nGroup1=%s\nGroup2=%s\n' $vml $vml >> $out/CymeLio.ini
 mono stubs/VMSim/bin/Debug/net48/VMSim.exe --port "$PORT" &
 sim=$!
 trap 'kill $sim 2>/dev/null' EXIT

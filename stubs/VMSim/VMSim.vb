@@ -1,7 +1,7 @@
 ' VMSim: a stand-in for the VM15/VM25 system (its SCADA) and its bus instruments, for CymeLio to talk to on
 ' 127.0.0.1 only. Main loads the state (data file or the built-in default below) and starts the listeners;
 ' each protocol part is in its own file (ScadaTcp.vb: the TCP links) and works on the shared State S.
-' Usage: mono VMSim.exe [--port P] [--data file]
+' Usage: mono VMSim.exe [--port P] [--data file] | --make-package dir (ScadaHttp.vb: writes the sample package)
 Imports System.IO
 Imports System.IO.Compression
 
@@ -21,8 +21,10 @@ Module Program
         Port = CInt(Opt("--port", "4000"))
         Dim data = Opt("--data", "")
         S.Load(If(data = "", DefaultData, File.ReadAllText(data)))
+        StartScadaHttp()
         StartTcp()
         ' Further listeners (other files) are started here.
+        StartVMLink()
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
 
@@ -47,6 +49,7 @@ Module Program
     '   inst <name> <AddrF> <AddrC> <EnableMask> <EEsize> <EEid char> <EEver>   a present bus instrument
     '   client <id> <type 1 Panel|2 HMI|3 OCX|5 VMLink> <EEsize> <EEid char> <EEver>
     '   ver <tab> <par> <a.b.yymmdd>                    SwVer (a*10+b) u16 + SwRev u16 of the last unit's table
+    '                                                   (a unit's first: its version, set by a firmware update)
     '   set <tab> <par> <byte> ...                      raw bytes in the last unit's table
     '   xml <text>                                      last client's memory = id, ver, Int32 len, gzip(text)
     ' EEPROM images are id, ver, then (seed*31 + offset) mod 256 (seed = AddrF or client id). A client's
@@ -87,6 +90,7 @@ Public Class Unit
     Public Id As Integer, Type As Integer            ' clients: id and eClientType
     Public AddrF As Integer, AddrC As Integer, Mask As UInteger   ' instruments
     Public EE As Byte() = {}
+    Public VerTab As Integer = -1, VerPar As Integer     ' where its version is (its first "ver")
     Public Tabs As New Dictionary(Of Integer, Byte())
 
     ' Table t, 256 bytes made on first use; a parameter number is a byte offset in it.
@@ -144,6 +148,7 @@ Public Class State
                     u.EE = Pattern(Num(w(3)), w(4), Num(w(5)), u.Id)
                     Clients.Add(u)
                 Case "ver"
+                    If u.VerTab < 0 Then u.VerTab = Num(w(1)) : u.VerPar = Num(w(2))
                     Dim v = w(3).Split("."c), r = v(2)
                     Put(u.Tab(Num(w(1))), Num(w(2)), CInt(v(0)) * 10 + CInt(v(1)), 2)
                     Put(u.Tab(Num(w(1))), Num(w(2)) + 2, CInt(Mid(r, 1, 2)) + (CInt(Mid(r, 3, 2)) << 7) + (CInt(Mid(r, 5, 2)) << 11), 2)
