@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports CymeLio
 
 Public Class ConnectTests
@@ -23,5 +25,36 @@ Public Class ConnectTests
         frm.ConnectionClose()
         Assert.Equal(0, frm.lstStrums.Items.Count)
         Assert.False(cVMSys.IsConnected)
+    End Sub
+
+    ''' <summary>
+    ''' Sends a poll mask to a peer that answers with the given RSPT payload and checksum.
+    ''' </summary>
+    Private Shared Function PollAnsweredWith(payload As Byte(), chkDelta As Integer) As eBck_Result
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Using c As New TcpClient()
+            c.Connect(IPAddress.Loopback, CType(l.LocalEndpoint, IPEndPoint).Port)
+            Using peer As TcpClient = l.AcceptTcpClient()
+                Dim sum As Integer = payload.Length + payload.Sum(Function(b) CInt(b))
+                Dim reply As Byte() = New Byte() {&H52, &H53, &H50, &H54, CByte(payload.Length), CByte((&HFF - sum Mod 256 + chkDelta) And &HFF)}.Concat(payload).ToArray
+                ' The request (FCMD, length, checksum, 'P' and the mask) is read before the reply goes.
+                Dim answer = Threading.Tasks.Task.Run(Sub()
+                                                          Dim req(10) As Byte
+                                                          peer.GetStream.Read(req, 0, req.Length)
+                                                          peer.GetStream.Write(reply, 0, reply.Length)
+                                                      End Sub)
+                PollAnsweredWith = VMSystem.ScadaSelPolling(c, 1UI)
+                answer.Wait()
+            End Using
+        End Using
+        l.Stop()
+    End Function
+
+    <Fact>
+    Public Sub ReplyWithWrongChecksumOrLengthIsAnError()
+        Assert.Equal(eBck_Result.OK, PollAnsweredWith({0, 0}, 0))
+        Assert.NotEqual(eBck_Result.OK, PollAnsweredWith({0, 0}, 1))
+        Assert.NotEqual(eBck_Result.OK, PollAnsweredWith({0, 0, 0}, 0))
     End Sub
 End Class
