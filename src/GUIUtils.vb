@@ -11,7 +11,7 @@ Public Module GUIUtils
     ''' maxSteps stops the wait after that many steps (0 = no such limit).
     ''' </summary>
     Public Function WaitOne(ByVal h As WaitHandle, ByVal timeoutMs As Integer, ByVal stepMs As Integer, ByVal maxSteps As Integer) As Boolean
-        If Not Application.MessageLoop Then Return h.WaitOne(timeoutMs)
+        If Not OnUIThread() Then Return h.WaitOne(timeoutMs)
         If stepMs <= 0 Then stepMs = PUMP_STEP_MS
         Dim sw As Stopwatch = Stopwatch.StartNew
         Dim n As Integer = 0
@@ -23,8 +23,14 @@ Public Module GUIUtils
         Return h.WaitOne(0)
     End Function
 
+    ' The thread of the open forms. (Mono's Application.MessageLoop turns False for good once a modal
+    ' dialog has closed.)
+    Private Function OnUIThread() As Boolean
+        Return Application.OpenForms.Count > 0 AndAlso Not Application.OpenForms(0).InvokeRequired
+    End Function
+
     Public Sub Sleep(ByVal ms As Integer)
-        If Not Application.MessageLoop Then
+        If Not OnUIThread() Then
             Thread.Sleep(ms)
             Return
         End If

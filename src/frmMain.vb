@@ -239,7 +239,8 @@ Public Class frmMain
         Try
             modUpdate.UpdateFirmware()
         Finally
-            If m_Op = eBck_Action.eBck_Update Then SetCommandsForOp(eBck_Action.eBck_Idle)
+            ' A run that goes on (on its timer) sets Idle when it ends (modUpdate.RestoreUIAfterUpdate).
+            If m_Op = eBck_Action.eBck_Update AndAlso Not modUpdate.IsUpdateInProgress Then SetCommandsForOp(eBck_Action.eBck_Idle)
         End Try
     End Sub
 
@@ -269,7 +270,7 @@ Public Class frmMain
         If docs.Count > 0 Then
             If PrettyMessageBox(Me, sInfo, My.Resources.sTooltipInfo, MessageBoxButtons.OKCancel, MessageBoxIcon.Information) = DialogResult.OK Then
                 For Each sDoc As String In docs
-                    Process.Start(sDoc)
+                    modViewer.ShellOpen(sDoc)
                 Next
             End If
         Else

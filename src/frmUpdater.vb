@@ -187,17 +187,11 @@ Public Class frmUpdater
         lstStrums.Columns.Add(My.Resources.sCurrentVersionColumnDescription, 100, HorizontalAlignment.Right)
         lstStrums.Columns.Add(My.Resources.sEstimTimeColumnDescription, 75, HorizontalAlignment.Right)
         lstStrums.Columns.Add("HASH", "HASH", 106, HorizontalAlignment.Left, "")
-        ' Hidden by zero width, not removed, so sub-item positions stay the same for every user
-        ' level.
-        If Not IsSupervisor Then
-            lstStrums.Columns("HASH").Width = 0
-            lstStrums.Columns("FW ID").Width = 0
-        End If
-        cmdF1.Text = String.Empty
+        cmdF1.Text = "Update"
 
-        cmdF2.Text = String.Empty
+        cmdF2.Text = "Cancel"
         cmdF7.Text = String.Empty
-        cmdF8.Text = String.Empty
+        cmdF8.Text = "Login"
 
         ConfigureObject(g_cTT2, cmdF1, eHMI_Img.ImgUpdate, "", False, g_ShowToolTips)
         ConfigureObject(g_cTT2, cmdF2, eHMI_Img.ImgCancel, "", False, g_ShowToolTips)
@@ -468,6 +462,12 @@ Public Class frmUpdater
         lstStrums.Sorting = SortOrder.Ascending
         lstStrums.Sort()
         autoResizeColumns(lstStrums)
+        ' Hidden by zero width, not removed, so sub-item positions stay the same for every user
+        ' level; after the resize, which would widen them again.
+        If Not IsSupervisor Then
+            lstStrums.Columns("HASH").Width = 0
+            lstStrums.Columns("FW ID").Width = 0
+        End If
         ' Set last, so frmUpdater_Move only follows the dialog after the list is complete.
         m_Loaded = True
     End Sub

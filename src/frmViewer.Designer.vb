@@ -75,11 +75,13 @@ Partial Class frmViewer
         Me.cmdF1.Location = New System.Drawing.Point(0, 0)
         Me.cmdF1.Size = New System.Drawing.Size(90, 56)
         Me.cmdF1.Name = "cmdF1"
+        Me.cmdF1.Text = "OK"
         Me.cmdF1.UseVisualStyleBackColor = True
         Me.cmdF2.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.cmdF2.Location = New System.Drawing.Point(93, 0)
         Me.cmdF2.Size = New System.Drawing.Size(90, 56)
         Me.cmdF2.Name = "cmdF2"
+        Me.cmdF2.Text = "Cancel"
         Me.cmdF2.UseVisualStyleBackColor = True
         Me.pnlKeys.Controls.Add(Me.lblF1)
         Me.pnlKeys.Controls.Add(Me.lblF2)

@@ -19,15 +19,12 @@ Public Class frmViewer
         ResizeFontControls(Me)
         Me.Icon = frmMain.Icon
         Me.Text = g_Caption
-        cmdF1.Text = String.Empty
-        cmdF2.Text = String.Empty
         ConfigureObject(g_cTT2, cmdF1, eHMI_Img.GRD_V, "", False, g_ShowToolTips)
         ConfigureObject(g_cTT2, cmdF2, eHMI_Img.GRD_X, "", False, g_ShowToolTips)
 
         InitListView(lstStrums, True)
         lstStrums.Columns.RemoveAt(LST_COL_STS)
         lstStrums.Columns(LST_COL_DEV).Width = 285
-        lstStrums.Items.Clear()
         For Each cDev As Instrument In cDevsStrums.ColStrumFils.Values
             Dim item As ListViewItem = lstStrums.Items.Add(cDev.VisDescr)
             item.Tag = cDev

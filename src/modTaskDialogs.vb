@@ -20,7 +20,7 @@ Public Module modTaskDialogs
         If ctl IsNot Nothing AndAlso ctl.InvokeRequired Then
             Return CType(ctl.Invoke(New Func(Of DialogResult)(Function() PrettyMessageBox(owner, text, caption, buttons, icon, shown))), DialogResult)
         End If
-        Using frm As New Form, lbl As New Label, pic As New PictureBox, pnl As New FlowLayoutPanel
+        Using frm As New Form, lbl As New Label, pic As New PictureBox
             frm.Text = caption
             frm.FormBorderStyle = FormBorderStyle.FixedDialog
             frm.MinimizeBox = False
@@ -39,8 +39,6 @@ Public Module modTaskDialogs
             lbl.MaximumSize = New Size(480, 0)
             lbl.Text = text
             lbl.Location = New Point(If(pic.Image Is Nothing, 12, 60), 16)
-            pnl.AutoSize = True
-            pnl.FlowDirection = FlowDirection.RightToLeft
             Dim results As DialogResult()
             Select Case buttons
                 Case MessageBoxButtons.OKCancel : results = {DialogResult.OK, DialogResult.Cancel}
@@ -50,18 +48,17 @@ Public Module modTaskDialogs
                 Case MessageBoxButtons.RetryCancel : results = {DialogResult.Retry, DialogResult.Cancel}
                 Case Else : results = {DialogResult.OK}
             End Select
+            ' The buttons stand in a row at the bottom right, the first on the left.
+            Dim top As Integer = Math.Max(lbl.PreferredHeight, 32) + 28
+            Dim width As Integer = Math.Max(lbl.Left + lbl.PreferredWidth, 81 * results.Length) + 12
             Dim btns As New List(Of Button)
-            For Each r As DialogResult In results
-                Dim b As New Button With {.Text = r.ToString, .DialogResult = r}
-                btns.Add(b)
+            For i As Integer = 0 To results.Length - 1
+                btns.Add(New Button With {.Text = results(i).ToString, .DialogResult = results(i), .Size = New Size(75, 25),
+                                          .Location = New Point(width - 81 * (results.Length - i), top)})
             Next
-            btns.Reverse()
-            pnl.Controls.AddRange(btns.ToArray)
-            btns.Reverse()
-            Dim width As Integer = Math.Max(lbl.Left + lbl.PreferredWidth, pnl.PreferredSize.Width + 12) + 12
-            pnl.Location = New Point(width - pnl.PreferredSize.Width - 12, Math.Max(lbl.PreferredHeight, 32) + 28)
-            frm.ClientSize = New Size(width, pnl.Top + pnl.PreferredSize.Height + 12)
-            frm.Controls.AddRange(New Control() {pic, lbl, pnl})
+            frm.ClientSize = New Size(width + 6, top + 37)
+            frm.Controls.AddRange(New Control() {pic, lbl})
+            frm.Controls.AddRange(btns.ToArray)
             frm.AcceptButton = btns(0)
             If results.Contains(DialogResult.Cancel) Then frm.CancelButton = btns(results.ToList.IndexOf(DialogResult.Cancel))
             If shown IsNot Nothing Then

@@ -36,17 +36,18 @@ Public Class UsbKeyTests
         cDevsStrums.SelectedStrums.Add(0, cDevsStrums("MN1"))
         InitScadaSoap()
         PopulateAvailableFirmwares(Path.Combine(pkgDir, "sample.bspkg"))
-        ' The SCADA replies come through the dialog's message loop.
+        ' Run inside the dialog's message loop, through which the SCADA replies come.
         Dim f7Enabled As Boolean
         Using dlg As New frmUpdater
-            AddHandler dlg.Shown, Sub()
-                                      dlg.lstStrums.Items(0).Selected = True
-                                      f7Enabled = dlg.cmdF7.Enabled
-                                      Using New DialogAnswerer(DialogResult.No)
-                                          dlg.OnDriveSelected(New ToolStripMenuItem With {.Tag = key}, EventArgs.Empty)
-                                      End Using
-                                      dlg.Close()
-                                  End Sub
+            AddHandler dlg.Shown, Sub() dlg.BeginInvoke(New MethodInvoker(
+                Sub()
+                    dlg.lstStrums.Items(0).Selected = True
+                    f7Enabled = dlg.cmdF7.Enabled
+                    Using New DialogAnswerer(DialogResult.No)
+                        dlg.OnDriveSelected(New ToolStripMenuItem With {.Tag = key}, EventArgs.Empty)
+                    End Using
+                    dlg.Close()
+                End Sub))
             Application.Run(dlg)
         End Using
         Assert.True(f7Enabled)

@@ -27,7 +27,6 @@ Public Class ViewerTests
         File.WriteAllText(Path.Combine(m_Dir, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> " & m_Dir & "/opened" & vbLf)
         Process.Start("chmod", "+x " & m_Dir & "/xdg-open").WaitForExit()
         Environment.SetEnvironmentVariable("PATH", m_Dir & ":" & Environment.GetEnvironmentVariable("PATH"))
-        Environment.CurrentDirectory = m_Dir
         Dim frm As frmMain = TestEnv.MainForm()
         Using New DialogAnswerer(DialogResult.OK)
             If Not cVMSys.IsConnected Then frm.ConnectionScan(False)
@@ -44,8 +43,9 @@ Public Class ViewerTests
         Return m_Bck
     End Function
 
-    ' Runs Viewer on the file: types the name into the file dialog (its editable combo box), checks the entries of the keys,
-    ' answers OK to any message and returns the messages' texts.
+    ' Runs Viewer on the file: types the name into the file dialog (its editable combo box), checks
+    ' the entries of the keys, answers OK to any message and returns the messages' texts. The XML
+    ' files go to m_Dir.
     Private Function View(sFile As String, ParamArray keys As String()) As List(Of String)
         Dim shown As New List(Of String)
         File.Delete(Path.Combine(m_Dir, "opened"))
@@ -69,7 +69,10 @@ Public Class ViewerTests
                                    Next
                                End Sub
             t.Start()
+            Dim cwd As String = Environment.CurrentDirectory
+            Environment.CurrentDirectory = m_Dir
             modViewer.Viewer(cVMSys.SystemType, TestEnv.MainForm())
+            Environment.CurrentDirectory = cwd
         End Using
         Return shown
     End Function

@@ -1,0 +1,95 @@
+Imports System.IO
+Imports CymeLio
+Imports CustDrawListViews
+
+''' <summary>
+''' Firmware update through VMSim's SCADA web service with its sample package (VMSim --make-package), as the
+''' main window's Update command runs it once its file dialog has given the package.
+''' </summary>
+Public Class UpdateTests
+    Private Shared ReadOnly PkgDir As String = MakePackage()
+
+    Private Shared Function MakePackage() As String
+        TestEnv.Start()
+        Dim d As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        Process.Start("mono", String.Format("""{0}"" --make-package ""{1}""", Path.Combine(RepoDir, "stubs/VMSim/bin/Debug/net48/VMSim.exe"), d)).WaitForExit()
+        Return d
+    End Function
+
+    Private Shared Sub SelectOnly(key As String)
+        cDevsStrums.SelectedStrums.Clear()
+        cDevsStrums.SelectedStrums.Add(0, cDevsStrums(key))
+    End Sub
+
+    ''' <summary>
+    ''' Updates instrument key from file: F1 in the firmware dialog, then the run to its end; with abort, F2 of
+    ''' the main window once the row shows some progress. The texts of the boxes shown are returned.
+    ''' </summary>
+    Private Shared Function RunUpdate(key As String, file As String, Optional abort As Boolean = False) As String
+        Dim frm As frmMain = TestEnv.Connected()
+        SelectOnly(key)
+        frm.SetCommandsForOp(frmMain.eBck_Action.eBck_Update)
+        Using ans As New DialogAnswerer(DialogResult.OK, Sub(f) If TypeOf f Is frmUpdater Then CType(f, frmUpdater).cmdF1.PerformClick())
+            modUpdate.UpdateFirmware(file)
+            Do While modUpdate.IsUpdateInProgress
+                Dim st As String = frm.lstStrums.Items(key).SubItems(LST_COL_STS).Text
+                If abort AndAlso st.EndsWith("%") AndAlso st <> "0%" Then
+                    frm.cmdF2.PerformClick()
+                    abort = False
+                End If
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Return String.Join("|", ans.Shown)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub UpdateFromSamplePackageFinishesAndRescanShowsNewVersion()
+        Dim shown As String = RunUpdate("MN1", Path.Combine(PkgDir, "sample.bspkg"))
+        Assert.Contains(CymeLio.My.Resources.sUpdateCompletedSuccessfully, shown)
+        Assert.Equal("12.1.220301", TestEnv.MainForm.lstStrums.Items("MN1").SubItems(LST_COL_VER).Text)
+    End Sub
+
+    <Fact>
+    Public Sub AbortMidwayEndsAbortedWithTheProgramsMessage()
+        Dim shown As String = RunUpdate("BN1", Path.Combine(PkgDir, "sample.bspkg"), True)
+        Assert.Contains(CymeLio.My.Resources.sUpdateAborted & vbCrLf & vbCrLf & String.Format(CymeLio.My.Resources.sUpdateErrorInfo, "Aborted", "fwupdAbortCauseOther", "fwupdErrorCodeAbort"), shown)
+        Assert.Equal(CymeLio.My.Resources.sFwUpdateAborted, TestEnv.MainForm.lstStrums.Items("BN1").SubItems(LST_COL_STS).Text)
+        Assert.Equal("12.0.210511", cDevsStrums("BN1").Version(True))
+    End Sub
+
+    <Fact>
+    Public Sub PackageWithWrongHashIsRefusedAtValidation()
+        Dim b As Byte() = File.ReadAllBytes(Path.Combine(PkgDir, "bn_main.bsupd"))
+        b(2000) = b(2000) Xor &HFF
+        Dim bad As String = Path.Combine(PkgDir, "bad.bsupd")
+        File.WriteAllBytes(bad, b)
+        Assert.Contains(CymeLio.My.Resources.sErrorStartUploadSession, RunUpdate("BN1", bad))
+        Assert.Equal("12.0.210511", cDevsStrums("BN1").Version(True))
+    End Sub
+
+    <Fact>
+    Public Sub RequisiteNotMetLocksTheRowForAUserNotForASupervisor()
+        ' TD1's bootloader is 301.2.210419; its firmware needs (VBOOT>=302.0.220101)&(VFW>=12.0.210101).
+        TestEnv.Connected()
+        SelectOnly("TD1")
+        InitScadaSoap()
+        PopulateAvailableFirmwares(Path.Combine(PkgDir, "sample.bspkg"))
+        Try
+            For Each sup As Boolean In {False, True}
+                IsSupervisor = sup
+                Using ans As New DialogAnswerer(DialogResult.OK), dlg As New frmUpdater
+                    dlg.Reset()
+                    dlg.Show()
+                    Dim row As SelectVisibleCheckboxListViewItem = dlg.lstStrums.Items(0)
+                    Assert.Equal(sup, row.CheckBoxEnabled)
+                    Assert.Equal(Not sup, String.Join("|", ans.Shown).Contains(CymeLio.My.Resources.sRequisiteNotMet))
+                    dlg.Close()
+                End Using
+            Next
+        Finally
+            IsSupervisor = False
+        End Try
+    End Sub
+End Class
