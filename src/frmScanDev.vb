@@ -430,6 +430,8 @@ Public Class frmScanDev
         ConfigureObject(g_cTT, cmdF3, eHMI_Img.IMG_CONFIG, "", False, g_ShowToolTips)
         ConfigureObject(g_cTT, cmdF4, eHMI_Img.IMG_SIGNAL1, "", False, g_ShowToolTips)
         ConfigureObject(g_cTT, cmdF5, eHMI_Img.IMG_SIGNAL2, "", False, g_ShowToolTips)
+        ' The command images are blank: the buttons say what they do, as in frmMain.
+        cmdF1.Text = "Search" : cmdF2.Text = "Stop" : cmdF3.Text = "Setup" : cmdF4.Text = "Signal ON" : cmdF5.Text = "Signal OFF"
 
 
         If m_IP.Length > 1 Then

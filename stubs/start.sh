@@ -16,6 +16,8 @@ out=src/bin/Debug/net48
 # The VMLink search's groups: VMSim's VMLink stand-in on 127.<PORT/256>.<PORT%256>.2.
 vml=127.$((PORT>>8)).$((PORT&255)).2
 grep -q '^\[VMLink\]' $out/CymeLio.ini || printf '[VMLink]\nGroup1=%s\nGroup2=%s\n' $vml $vml >> $out/CymeLio.ini
+# The sample firmware package of VMSim's SCADA web service: /tmp/cymelio-pkg/sample.bspkg.
+mono stubs/VMSim/bin/Debug/net48/VMSim.exe --make-package /tmp/cymelio-pkg
 mono stubs/VMSim/bin/Debug/net48/VMSim.exe --port "$PORT" &
 sim=$!
 trap 'kill $sim 2>/dev/null' EXIT

@@ -62,7 +62,7 @@ Module ScadaHttp
                     Dim doc As New XmlDocument
                     doc.LoadXml(Encoding.UTF8.GetString(m.ToArray))
                     Dim e = CType(doc.GetElementsByTagName("Body", SoapNs)(0).SelectSingleNode("*"), XmlElement)
-                    r = Call1(e.LocalName, e)
+                    r = SoapReply(e.LocalName, e)
                     If r IsNot Nothing Then r = String.Format("<m:{0}Response xmlns:m=""{1}"">{2}</m:{0}Response>", e.LocalName, e.NamespaceURI, r)
                 End If
             End SyncLock
@@ -94,7 +94,7 @@ Module ScadaHttp
     End Function
 
     ' The reply elements of operation op with request element e; Nothing for the one-way ones.
-    Private Function Call1(op As String, e As XmlElement) As String
+    Private Function SoapReply(op As String, e As XmlElement) As String
         Dim R = Function(v) "<result>" & Esc(If(TypeOf v Is Boolean Or TypeOf v Is Double, XmlConvert.ToString(v), CStr(v))) & "</result>"
         Select Case op
             Case "PreValidate" : Return R(PreValid())

@@ -29,8 +29,12 @@ Public Class UpdateTests
         Dim frm As frmMain = TestEnv.Connected()
         SelectOnly(key)
         frm.SetCommandsForOp(frmMain.eBck_Action.eBck_Update)
-        Using ans As New DialogAnswerer(DialogResult.OK, Sub(f) If TypeOf f Is frmUpdater Then CType(f, frmUpdater).cmdF1.PerformClick())
+        ' F1 in the firmware dialog once Load has listed its rows (Load pumps messages before that).
+        Using t As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler t.Tick, Sub() Application.OpenForms.OfType(Of frmUpdater).Where(Function(f) f.lstStrums.Items.Count > 0).ToList.ForEach(Sub(f) f.cmdF1.PerformClick())
             modUpdate.UpdateFirmware(file)
+        End Using
+        Using ans As New DialogAnswerer(DialogResult.OK)
             Do While modUpdate.IsUpdateInProgress
                 Dim st As String = frm.lstStrums.Items(key).SubItems(LST_COL_STS).Text
                 If abort AndAlso st.EndsWith("%") AndAlso st <> "0%" Then
