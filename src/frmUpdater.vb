@@ -190,7 +190,7 @@ Public Class frmUpdater
         cmdF1.Text = "Update"
 
         cmdF2.Text = "Cancel"
-        cmdF7.Text = String.Empty
+        cmdF7.Text = "USB key"
         cmdF8.Text = "Login"
 
         ConfigureObject(g_cTT2, cmdF1, eHMI_Img.ImgUpdate, "", False, g_ShowToolTips)

@@ -49,8 +49,9 @@ Public Module modTaskDialogs
                 Case Else : results = {DialogResult.OK}
             End Select
             ' The buttons stand in a row at the bottom right, the first on the left.
-            Dim top As Integer = Math.Max(lbl.PreferredHeight, 32) + 28
-            Dim width As Integer = Math.Max(lbl.Left + lbl.PreferredWidth, 81 * results.Length) + 12
+            Dim textSize As Size = lbl.GetPreferredSize(New Size(480, 0))
+            Dim top As Integer = Math.Max(textSize.Height, 32) + 28
+            Dim width As Integer = Math.Max(lbl.Left + textSize.Width, 81 * results.Length) + 12
             Dim btns As New List(Of Button)
             For i As Integer = 0 To results.Length - 1
                 btns.Add(New Button With {.Text = results(i).ToString, .DialogResult = results(i), .Size = New Size(75, 25),
