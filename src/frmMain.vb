@@ -93,8 +93,8 @@ Public Class frmMain
     Public Sub UpdateCommandsBar()
         Dim idle As Boolean = (m_Op = eBck_Action.eBck_Idle)
         Dim connected As Boolean = idle AndAlso cVMSys.IsConnected
-        ConfigureObject(g_cTT, cmdF1, If(connected, eHMI_Img.Srv_Disconnect, eHMI_Img.Srv_Connect), "", False, g_ShowToolTips)
-        cmdF1.Text = If(connected, "Disconnect", "Connect")
+        ConfigureObject(g_cTT, cmdF1, If(cVMSys.IsConnected, eHMI_Img.Srv_Disconnect, eHMI_Img.Srv_Connect), "", False, g_ShowToolTips)
+        cmdF1.Text = If(cVMSys.IsConnected, "Disconnect", "Connect")
         cmdF1.Enabled = idle
         cmdF2.Enabled = Not idle
         cmdF3.Enabled = connected AndAlso lstStrums.CheckedItems.Count > 0
