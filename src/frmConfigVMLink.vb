@@ -43,8 +43,9 @@ Public Class frmConfigVMLink
     End Sub
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
-        ' The frames carry the addresses as IPv4 octets: a text that is not one is refused.
-        If Not m_Addr.Concat(m_Mask).Concat(m_Gw).All(Function(c) Net.IPAddress.TryParse(c.Text, Nothing)) Then
+        ' The frames carry the addresses as IPv4 octets and the CPort in 16 bits: a value that does
+        ' not fit is refused.
+        If Not m_Addr.Concat(m_Mask).Concat(m_Gw).All(Function(c) Net.IPAddress.TryParse(c.Text, Nothing)) OrElse txtCPort.IntValue > UShort.MaxValue Then
             Beep()
             Return
         End If

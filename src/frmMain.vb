@@ -396,7 +396,8 @@ Public Class frmMain
                 SetRowStatus(cStrum, My.Resources.sReadOk, Color.Green)
             Case eInstrEvt.DevError, eInstrEvt.DevFilError
                 If cStrum IsNot Nothing Then
-                    If eAct = eInstrEvt.DevError Then AddInstrument(cStrum)
+                    ' A client that is not found or not of the system type is left out.
+                    If eAct = eInstrEvt.DevError AndAlso Not cStrum.IsClient Then AddInstrument(cStrum)
                     SetRowStatus(cStrum, CStr(sMsg), Color.Red)
                 End If
             Case eInstrEvt.DevChangeVersion

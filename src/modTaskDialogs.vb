@@ -50,6 +50,9 @@ Public Module modTaskDialogs
             End Select
             ' The buttons stand in a row at the bottom right, the first on the left.
             Dim textSize As Size = lbl.GetPreferredSize(New Size(480, 0))
+            ' The label keeps this size: once shown, Mono's AutoSize measures fewer lines than it draws.
+            lbl.AutoSize = False
+            lbl.Size = textSize
             Dim top As Integer = Math.Max(textSize.Height, 32) + 28
             Dim width As Integer = Math.Max(lbl.Left + textSize.Width, 81 * results.Length) + 12
             Dim btns As New List(Of Button)

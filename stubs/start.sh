@@ -7,7 +7,9 @@ cd "$(dirname "$0")/.."
 PORT=${PORT:-4000}
 dotnet build stubs/VMSim/VMSim.vbproj -nologo -v q
 dotnet build src/CymeLio.vbproj -nologo -v q
-export MONO_IOMAP=all MONO_REGISTRY_PATH="$PWD/stubs/registry"
+# MONO_THREADS_PER_CPU: the firmware update's SOAP calls need a pool thread while its timer's ticks wait
+# for the UI thread (see README).
+export MONO_IOMAP=all MONO_REGISTRY_PATH="$PWD/stubs/registry" MONO_THREADS_PER_CPU=50
 # The USB key of the WMI stand-in (stubs/System.Management): a folder.
 export CYMELIO_USBKEY=${CYMELIO_USBKEY:-/tmp/cymelio-usbkey}
 mkdir -p "$CYMELIO_USBKEY"

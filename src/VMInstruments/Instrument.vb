@@ -685,7 +685,7 @@ Public Class Instrument
                     If IsClient Then
                         Dim Inst As Instrument
                         Inst = Instruments.RetriveScadaClient(Me, m_VmSys, eBck_Result.OK)
-                        If Inst IsNot Nothing Then
+                        If Inst IsNot Nothing AndAlso Inst IsNot Me Then
                             With Inst
                                 m_SwVer = .SwVer
                                 m_SwRev = .SwRev

@@ -1,6 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 Imports CymeLio
+Imports CymeLio.VMInstruments
 
 Public Class ConnectTests
     Private Shared Function Row(frm As frmMain, key As String) As String
@@ -25,6 +26,26 @@ Public Class ConnectTests
         frm.ConnectionClose()
         Assert.Equal(0, frm.lstStrums.Items.Count)
         Assert.False(cVMSys.IsConnected)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectAsVM15ToAVM25SystemListsNoClientAndEndsIdle()
+        Dim frm As frmMain = TestEnv.MainForm()
+        frm.ConnectionClose()
+        Dim before As eSystemType = cVMSys.SystemType
+        cVMSys.SystemType(True) = eSystemType.VM15
+        Try
+            frm.ConnectionScan(False)
+            Application.DoEvents()
+            Assert.True(cVMSys.IsConnected)
+            Assert.Null(Row(frm, "PA2"))
+            Assert.Null(Row(frm, "PC3"))
+            Assert.True(frm.cmdF1.Enabled)
+            Assert.False(frm.cmdF2.Enabled)
+        Finally
+            frm.ConnectionClose()
+            cVMSys.SystemType(True) = before
+        End Try
     End Sub
 
     ''' <summary>

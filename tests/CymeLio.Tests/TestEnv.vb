@@ -41,6 +41,8 @@ Public Module TestEnv
         Dim psi As New ProcessStartInfo("mono", String.Format("""{0}"" --port {1}", Path.Combine(RepoDir, "stubs/VMSim/bin/Debug/net48/VMSim.exe"), SimPort)) With {.UseShellExecute = False}
         m_Sim = Process.Start(psi)
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not m_Sim.HasExited Then m_Sim.Kill()
+        ' The test host may be ended before ProcessExit: tests/run.sh ends VMSim by this id.
+        File.WriteAllText(Path.Combine(here, "VMSim.pid"), m_Sim.Id.ToString)
         File.WriteAllText(Path.Combine(ExeDir, "CymeLio.ini"), String.Format("[Settings]{0}TCP/IP=127.0.0.1{0}Port={1}{0}", vbCrLf, SimPort))
         Threading.Thread.Sleep(1500)
         InitApp()

@@ -25,6 +25,16 @@ Public Class UsbKeyTests
         Assert.Empty(DiskUtils.RemovableFatUSBDisks)
     End Sub
 
+    ''' <summary>
+    ''' The lowest row of the label's text as the label draws it with room below.
+    ''' </summary>
+    Private Shared Function TextBottom(lbl As Label) As Integer
+        Using probe As New Label With {.Font = lbl.Font, .Text = lbl.Text, .Size = New Size(lbl.Width, lbl.Height + 100)}, bmp As New Bitmap(probe.Width, probe.Height)
+            probe.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
+            Return Enumerable.Range(0, bmp.Height).Last(Function(y) Enumerable.Range(0, bmp.Width).Any(Function(x) bmp.GetPixel(x, y).GetBrightness < 0.4))
+        End Using
+    End Function
+
     <Fact>
     Public Sub MnFirmwareOfTheSelectedRowIsWrittenOntoTheKey()
         TestEnv.Connected()
@@ -38,12 +48,17 @@ Public Class UsbKeyTests
         PopulateAvailableFirmwares(Path.Combine(pkgDir, "sample.bspkg"))
         ' Run inside the dialog's message loop, through which the SCADA replies come.
         Dim f7Enabled As Boolean
+        Dim box As Label = Nothing, drawnBottom As Integer
         Using dlg As New frmUpdater
             AddHandler dlg.Shown, Sub() dlg.BeginInvoke(New MethodInvoker(
                 Sub()
                     dlg.lstStrums.Items(0).Selected = True
                     f7Enabled = dlg.cmdF7.Enabled
-                    Using New DialogAnswerer(DialogResult.No)
+                    ' The eject question is drawn whole inside its box.
+                    Using New DialogAnswerer(DialogResult.No, Sub(f)
+                                                                   box = f.Controls.OfType(Of Label).First
+                                                                   drawnBottom = TextBottom(box)
+                                                               End Sub)
                         dlg.OnDriveSelected(New ToolStripMenuItem With {.Tag = key}, EventArgs.Empty)
                     End Using
                     dlg.Close()
@@ -51,6 +66,8 @@ Public Class UsbKeyTests
             Application.Run(dlg)
         End Using
         Assert.True(f7Enabled)
+        Assert.EndsWith("Do you want to eject it now?", box.Text)
+        Assert.InRange(drawnBottom, 0, box.Height - 1)
         Assert.Contains("File=MN_01.bin", File.ReadAllText(Path.Combine(key, "Boot.inf")))
         Assert.True(File.Exists(Path.Combine(key, "Multi.inf")))
         ' Sections app 0x4000 (8192 bytes) and data 0x6400 (2048 bytes) follow the 1024-byte header;

@@ -53,6 +53,12 @@ Public Class VMLinkTests
                                               MC.SetCfg(p)
                                           End Sub
             frm.Show()
+            ' A CPort past 16 bits is refused: nothing is sent and the dialog stays open.
+            frm.txtCPort.Text = "99999"
+            frm.cmdOK.PerformClick()
+            Assert.Equal(DialogResult.None, frm.DialogResult)
+            Assert.Equal(before.cport, Search().cport)
+            frm.txtCPort.Text = before.cport.ToString
             frm.txtName.Text = "Line 7"
             frm.ipAddr1.Text = "10.1.2.3"
             frm.cmdOK.PerformClick()
