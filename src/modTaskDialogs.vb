@@ -36,6 +36,8 @@ Public Module modTaskDialogs
                 Case MessageBoxIcon.Information : pic.Image = SystemIcons.Information.ToBitmap
             End Select
             lbl.AutoSize = True
+            ' Under Mono, GDI+ text fits its measure; TextRenderer's cuts the line's underscores off.
+            lbl.UseCompatibleTextRendering = True
             lbl.MaximumSize = New Size(480, 0)
             lbl.Text = text
             lbl.Location = New Point(If(pic.Image Is Nothing, 12, 60), 16)

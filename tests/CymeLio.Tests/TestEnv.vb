@@ -34,6 +34,8 @@ Public Module TestEnv
 
     Public Sub Start()
         If m_Started Then Return
+        ' As the program's application framework sets it.
+        Application.SetCompatibleTextRenderingDefault(False)
         Dim here As String = Path.GetDirectoryName(GetType(TestEnv).Assembly.Location)
         File.Copy(Path.Combine(here, "dllAnalisiFile.dll"), Path.Combine(ExeDir, "dllAnalisiFile.dll"), True)
         SimPort = FreePort()
@@ -64,6 +66,16 @@ Public Module TestEnv
         If Not frm.Visible Then frm.Show()
         Application.DoEvents()
         Return frm
+    End Function
+
+    ''' <summary>
+    ''' The lowest row of the label's text as the label draws it with room below.
+    ''' </summary>
+    Public Function TextBottom(lbl As Label) As Integer
+        Using probe As New Label With {.UseCompatibleTextRendering = lbl.UseCompatibleTextRendering, .Font = lbl.Font, .Text = lbl.Text, .Size = New Size(lbl.Width, lbl.Height + 100)}, bmp As New Bitmap(probe.Width, probe.Height)
+            probe.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
+            Return Enumerable.Range(0, bmp.Height).Last(Function(y) Enumerable.Range(0, bmp.Width).Any(Function(x) bmp.GetPixel(x, y).GetBrightness < 0.4))
+        End Using
     End Function
 
     ''' <summary>

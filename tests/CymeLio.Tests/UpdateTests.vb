@@ -74,6 +74,29 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub FirmwareWithBadHeaderIsRefusedInABoxThatShowsItsNameWhole()
+        TestEnv.Connected()
+        SelectOnly("BN1")
+        Dim b As Byte() = File.ReadAllBytes(Path.Combine(PkgDir, "bn_main.bsupd"))
+        b(0) = b(0) Xor &HFF
+        ' A short name, so that the message is one line.
+        Dim bad As String = Path.Combine(Path.GetTempPath, "bn_badhdr.bsupd")
+        File.WriteAllBytes(bad, b)
+        Dim box As Label = Nothing, drawnBottom As Integer
+        ' The box comes first, then the firmware dialog with nothing to update: both are cancelled.
+        Using New DialogAnswerer(DialogResult.Cancel, Sub(f)
+                                                           If box IsNot Nothing Then Return
+                                                           box = f.Controls.OfType(Of Label).First
+                                                           drawnBottom = TextBottom(box)
+                                                       End Sub)
+            modUpdate.UpdateFirmware(bad)
+        End Using
+        Assert.Equal(String.Format(CymeLio.My.Resources.sErrorValidation, bad, ""), box.Text)
+        Assert.InRange(drawnBottom, 0, box.Height - 1)
+        Assert.Empty(AvailableFirmwares)
+    End Sub
+
+    <Fact>
     Public Sub RequisiteNotMetLocksTheRowForAUserNotForASupervisor()
         ' TD1's bootloader is 301.2.210419; its firmware needs (VBOOT>=302.0.220101)&(VFW>=12.0.210101).
         TestEnv.Connected()

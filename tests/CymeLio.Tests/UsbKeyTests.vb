@@ -25,16 +25,6 @@ Public Class UsbKeyTests
         Assert.Empty(DiskUtils.RemovableFatUSBDisks)
     End Sub
 
-    ''' <summary>
-    ''' The lowest row of the label's text as the label draws it with room below.
-    ''' </summary>
-    Private Shared Function TextBottom(lbl As Label) As Integer
-        Using probe As New Label With {.Font = lbl.Font, .Text = lbl.Text, .Size = New Size(lbl.Width, lbl.Height + 100)}, bmp As New Bitmap(probe.Width, probe.Height)
-            probe.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
-            Return Enumerable.Range(0, bmp.Height).Last(Function(y) Enumerable.Range(0, bmp.Width).Any(Function(x) bmp.GetPixel(x, y).GetBrightness < 0.4))
-        End Using
-    End Function
-
     <Fact>
     Public Sub MnFirmwareOfTheSelectedRowIsWrittenOntoTheKey()
         TestEnv.Connected()
