@@ -57,7 +57,7 @@ Partial Class frmPassword
         'frmPassword
         '
         resources.ApplyResources(Me, "$this")
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         Me.CancelButton = Me.cmdKO
         Me.ControlBox = False
         Me.Controls.Add(Me.cmdKO)

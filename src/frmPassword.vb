@@ -13,10 +13,11 @@ Public Class frmPassword
     End Sub
 
     Private Sub ExamPwd()
-        If txtPassword.Text = "DEBUG" Then
+        If txtPassword.Text = My.Settings.PASSWORD_DEBUG Then
             IsDebug = True
             IsSupervisor = True
-        ElseIf txtPassword.Text = "SERVICE" Or txtPassword.Text = sPwd_ Then
+            LogEvent("Login Debug", EventLogEntryType.Information)
+        ElseIf txtPassword.Text = My.Settings.PASSWORD_SERVICE Or txtPassword.Text = sPwd_ Then
             IsDebug = False
             IsSupervisor = True
             LogEvent("Login Superuser", EventLogEntryType.Information)

@@ -234,6 +234,24 @@ Namespace My
                 Return CType(Me("FOLDER_VM15_ROOT"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("SERVICE")> _
+        Public ReadOnly Property PASSWORD_SERVICE() As String
+            Get
+                Return CType(Me("PASSWORD_SERVICE"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("DEBUG")> _
+        Public ReadOnly Property PASSWORD_DEBUG() As String
+            Get
+                Return CType(Me("PASSWORD_DEBUG"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -52,6 +52,7 @@ Public Class StartTests
         Login(frm, Function(l) "DEBUG")
         Assert.True(IsDebug)
         Assert.Equal("Developer", frm.lblUser.Text)
+        Assert.Contains("Login Debug", File.ReadLines(modGenerale.Log.FullFileName).Last)
         Login(frm, Function(l) "")
         Assert.False(IsSupervisor Or IsDebug)
     End Sub
