@@ -252,7 +252,7 @@ Public Class VMSystem
         Connected
     End Enum
 
-    Private m_HMICode As Byte = 0
+    Private m_HMICode As Integer = 0
     Private m_HostName As String = String.Empty
     Private m_HostPort As Integer = 0
     Private m_ComPort As String = String.Empty
@@ -1698,7 +1698,7 @@ Public Class VMSystem
                 If (value = eSystemType.Client) Then
                     LogEvent("Error Retrive System Type by Client", EventLogEntryType.Error)
                     LogEvent("System Type Forced VM25", EventLogEntryType.Warning)
-                    m_SystemType = eSystemType.VM25
+                    value = eSystemType.VM25
                 End If
 
                 RaiseEvent OnChangeProperty(Me, "SystemType", m_SystemType, value)

@@ -72,6 +72,27 @@ Public Class ConnectTests
         l.Stop()
     End Function
 
+    ' A local SCADA that refuses the login (status BadID) is held by another instance: the next port is tried.
+    <Fact>
+    Public Sub LocalScadaRefusingTheLoginMovesToTheNextPort()
+        TestEnv.Start()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        Dim peer = Threading.Tasks.Task.Run(Sub()
+                                                Using c As TcpClient = l.AcceptTcpClient()
+                                                    Dim req(8) As Byte
+                                                    c.GetStream.Read(req, 0, req.Length)
+                                                    c.GetStream.Write({&H52, &H53, &H50, &H54, 2, &HED, &H10, 0}, 0, 8)
+                                                End Using
+                                            End Sub)
+        Dim s As New VMSystem
+        s.OpenConnection("localhost", port)
+        peer.Wait()
+        l.Stop()
+        Assert.Equal(port + 100, s.HostPort)
+    End Sub
+
     <Fact>
     Public Sub ReplyWithWrongChecksumOrLengthIsAnError()
         Assert.Equal(eBck_Result.OK, PollAnsweredWith({0, 0}, 0))
