@@ -233,7 +233,7 @@ Public Class CLogs
         If Folder.Length <= 3 Then
             Exit Function
         End If
-        Dim sDev As String = IIf(Folder.StartsWith("\\"), Folder.Substring(0, Folder.IndexOf("\") + 1), IIf(Folder.StartsWith(Path.DirectorySeparatorChar), "", Folder.Substring(0, 2)))
+        Dim sDev As String = IIf(Folder.StartsWith("\\"), Folder.Substring(0, Folder.IndexOf("\", 2) + 1), IIf(Folder.StartsWith(Path.DirectorySeparatorChar), "", Folder.Substring(0, 2)))
         If sDev <> "" Then Folder = Folder.Replace(sDev, "")
         Dim ap() As String = Folder.Split(Path.DirectorySeparatorChar)
         For Each s As String In ap

@@ -153,7 +153,7 @@ Module modViewer
 
                                 ' The first 6 bytes are a header (id character, sub-number, Int32
                                 ' length); the gzip stream starts after them.
-                                Dim st = New GZipStream(New MemoryStream(strm.Bck_FilBuffer, 6, strm.Bck_BckBuffer.Length - 6), CompressionMode.Decompress)
+                                Dim st = New GZipStream(New MemoryStream(strm.Bck_FilBuffer, 6, strm.Bck_FilBuffer.Length - 6), CompressionMode.Decompress)
                                 Dim bytes = New Byte(1023) {}
                                 Dim bytesRead = st.Read(bytes, 0, bytes.Length)
                                 'Insert commented header for compressed stream
