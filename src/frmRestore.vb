@@ -32,6 +32,7 @@ Public Class frmRestore
     Private Sub frmRestore_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         DpyUserModeInfo(lblUser)
         InitChkBoxs()
+        UpdateRestoreEnabled()
     End Sub
 
     Private Sub frmRestore_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
@@ -149,6 +150,8 @@ Public Class frmRestore
 
                 If cDevBckFind IsNot Nothing Then
                     m_RestDev.Add(cDevBckFind, cDev)
+                    ' Paired devices are left out of the missing-device warning below.
+                    sDevNotSelected.Add(cDevBckFind.Key)
                 End If
             Catch ex As Exception
                 sDevNotFound.Add(cDev.VisDescr)
@@ -201,7 +204,8 @@ Public Class frmRestore
 
     Private Sub InitChkBoxs()
         chkOptions.Enabled = IsSupervisor
-        chkCalib.Enabled = IsSupervisor
+        ' UpdateRestoreEnabled enables calibration for a supervisor when the devices allow it.
+        chkCalib.Enabled = False
 
         ' Setting Checked raises CheckedChanged only when the value changes. That handler writes
         ' the same bit back and calls UpdateRestoreEnabled.

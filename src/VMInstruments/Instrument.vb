@@ -511,10 +511,12 @@ Public Class Instrument
                     iLen = 43
                 End If
 
-                cVMSys.ClientData_Rd(IdClient, iAddress, iLen, 4, iData)
-                'Serve l'inversione per via che l'Embedder è al contrario (big-Endian) ???
-                Array.Reverse(iData)
-                m_IPAddress = New System.Net.IPAddress(iData)
+                ' A failed read stores nothing, so the next read asks again.
+                If cVMSys.ClientData_Rd(IdClient, iAddress, iLen, 4, iData) = eBck_Result.OK Then
+                    'Serve l'inversione per via che l'Embedder è al contrario (big-Endian) ???
+                    Array.Reverse(iData)
+                    m_IPAddress = New System.Net.IPAddress(iData)
+                End If
             ElseIf m_IPAddress Is Nothing And (Sigla = "PC") Then
             End If
             ' For PC clients nothing is read, so this is Nothing unless it was set.
@@ -593,11 +595,12 @@ Public Class Instrument
                 ElseIf ClientType = eClientType.Panel OrElse ClientType = eClientType.Panel Then
                     LogEvent(String.Format("Use Telnet mode to:{0}", IPAddress), EventLogEntryType.Warning)
                     ' Older panels are asked over Telnet for the DISPLAYTYPE digit in their
-                    ' configuration file. The digit is taken from the last output line.
-                    Dim sOutput As String = GetStringByTelnet(IPAddress.ToString, 23, " cat /hmi/Pan25.ini | grep ""#define DISPLAYTYPE"" | cut -d / -f3 | cut -d [ -f 2 | head -c 1", vbCrLf)
+                    ' configuration file. The digit is taken from the last output line; no output (as
+                    ' when the address is unknown) leaves it UnKnown.
+                    Dim sOutput As String = GetStringByTelnet(IPAddress?.ToString, 23, " cat /hmi/Pan25.ini | grep ""#define DISPLAYTYPE"" | cut -d / -f3 | cut -d [ -f 2 | head -c 1", vbCrLf)
                     Debug.Print(sOutput)
-                    Dim vsArray() As String = sOutput.Split(vbCr)
-                    Dim sValue As String = vsArray(vsArray.Length - 1).Trim.Substring(0, 1)
+                    Dim vsArray() As String = sOutput.Trim.Split(vbCr)
+                    Dim sValue As String = Left(vsArray(vsArray.Length - 1).Trim, 1)
                     ' A non-numeric answer becomes 255, which maps to UnKnown.
                     If Not Byte.TryParse(sValue, c2) Then
                         c2 = 255
@@ -1078,6 +1081,7 @@ Public Class Instrument
         Public Sub Connect(ByVal Host As String, ByVal Port As Integer)
             ' A closed TcpClient cannot be reused, so a fresh one is made before each new attempt.
             If Not tcpClient.Connected Then
+                tcpClient.Close()
                 tcpClient = New TcpClient(AddressFamily.InterNetwork)
                 tcpClient.NoDelay = True 'x collo di bottiglia
             End If
@@ -1333,7 +1337,7 @@ Public Class Instrument
 
 
     Public Function [Compare](ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
-        Return (x > y)
+        Return DirectCast(x, Instrument).CompareTo(y)
     End Function
 
     Public Function CompareTo(ByVal obj As Object) As Integer Implements System.IComparable.CompareTo

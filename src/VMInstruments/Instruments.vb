@@ -315,7 +315,7 @@ Public Class Instruments
             If m_VmSys IsNot Nothing Then
                 Dim iCount As Integer = 0
                 For Each cTmp As Instrument In m_Strums
-                    If cTmp.SystemType = m_VmSys.SystemType Or m_VmSys.SystemType = eSystemType.UnKnown And m_VmSys.SystemType = eSystemType.VM25 Then
+                    If cTmp.SystemType = m_VmSys.SystemType Or m_VmSys.SystemType = eSystemType.UnKnown Or m_VmSys.SystemType = eSystemType.VM25 Then
                         iCount += 1
                     End If
                 Next
@@ -1497,6 +1497,7 @@ ExecuteStream:
                 If cSel.Bck_BckBuffer.Length < stDat_Hd.DataLen Then
                     LogEvent(String.Format("Device {0} {1} Memory is too less [{2}]/[{3}]", cSel.VisDescr, cSel.Num, cSel.Bck_BckBuffer.Length, stDat_Hd.DataLen), EventLogEntryType.Error)
                     CheckRestoreErrorCode(modGenerale.eRestoreErrorCode.BCK_ERR_BADSIZE, cSel)
+                    Runtime.InteropServices.Marshal.FreeCoTaskMem(pBuff)
                     bError = True
                 Else
                     Runtime.InteropServices.Marshal.Copy(cSel.Bck_BckBuffer, 0, pBuff, stDat_Hd.DataLen)
@@ -1566,11 +1567,12 @@ ExecuteStream:
                             LogEvent(String.Format("Merge Restore Failed."), EventLogEntryType.Error)
                             bError = True
                         End If
-                        Runtime.InteropServices.Marshal.FreeCoTaskMem(pBuffTmp)
-                        Runtime.InteropServices.Marshal.FreeCoTaskMem(pBuff)
                     Catch ex As Exception
                         LogEvent(ex)
                         bError = True
+                    Finally
+                        Runtime.InteropServices.Marshal.FreeCoTaskMem(pBuffTmp)
+                        Runtime.InteropServices.Marshal.FreeCoTaskMem(pBuff)
                     End Try
                 End If
             Else

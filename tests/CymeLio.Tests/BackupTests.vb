@@ -74,6 +74,14 @@ Public Class BackupTests
         Assert.False(cDevsStrums.MergeBckFile(sPath, bn, fBn))
         Application.DoEvents()
         Assert.Contains(CymeLio.My.Resources.sErrorIdNotMatch, frm.lstStrums.Items("BN1").SubItems(LST_COL_STS).Text)
+        ' A device and an entry of version 30.0 (past a byte) are merged.
+        fBn(False) = "A-3"
+        bn.Version(False) = "30.0.210511" : fBn.Version(False) = "30.0.210511"
+        Try
+            Assert.True(cDevsStrums.MergeBckFile(sPath, bn, fBn))
+        Finally
+            frm.DeviceReloadVersion("BN1")
+        End Try
         ' A device that differs from what was written fails the verify at the first changed byte.
         bn.Bck_RstBuffer = CType(bn.Bck_BckBuffer.Clone, Byte())
         Assert.Equal(eBck_Result.OK, cVMSys.SCADA_SlaveEEP_WR(bn.Address, 20, 1, {0, CByte(bn.Bck_BckBuffer(20) Xor &HFF)}))

@@ -23,9 +23,23 @@ Public Class ConnectTests
         Assert.Null(Row(frm, "BN2"))
         frm.DeviceReloadVersion("TD1")
         Assert.Equal("12.0.210511 T-2", Row(frm, "TD1"))
+        ' Instruments order by their key, also through their IComparer.
+        Dim cmp As Collections.IComparer = cDevsStrums("BN1")
+        Assert.True(cmp.Compare(cDevsStrums("BN1"), cDevsStrums("TD1")) < 0)
+        Assert.True(cmp.Compare(cDevsStrums("TD1"), cDevsStrums("BN1")) > 0)
         frm.ConnectionClose()
         Assert.Equal(0, frm.lstStrums.Items.Count)
         Assert.False(cVMSys.IsConnected)
+        Assert.Equal(cDevsStrums.Devices.Count, cDevsStrums.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PanelThatDoesNotAnswerHasNoAddressAndAnUnknownDisplay()
+        TestEnv.Connected()
+        ' The system has no client 9; the panel's version is not known, so its display is asked over Telnet.
+        Dim pa As New Instrument(eClientType.Panel, 9)
+        Assert.Null(pa.IPAddress)
+        Assert.Equal(eDeviceType.UnKnown, pa.Display)
     End Sub
 
     <Fact>
