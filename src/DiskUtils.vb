@@ -17,9 +17,10 @@ Friend Class DiskUtils
                     ' Strips control characters 0x00–0x1F.
                     Dim name As String = Regex.Replace(CStr(queryDrive("Name")), "[\000-\037]", "")
                     Dim label As String = Regex.Replace(CStr(queryDrive("VolumeName")), "[\000-\037]", "")
-                    ' OK holds when the file system name starts with "FAT", e.g. FAT32. Add throws
-                    ' on a repeated drive letter.
-                    RetVal.Add(name, New cUSBKey With {.Label = label, .OK = queryDrive("FileSystem").ToString.StartsWith("FAT"), .Type = queryDrive("FileSystem").ToString})
+                    ' OK holds when the file system name starts with "FAT", e.g. FAT32; an unformatted
+                    ' partition has none and is listed with an empty type. Add throws on a repeated
+                    ' drive letter.
+                    RetVal.Add(name, New cUSBKey With {.Label = label, .OK = If(queryDrive("FileSystem"), "").ToString.StartsWith("FAT"), .Type = If(queryDrive("FileSystem"), "").ToString})
                 Next
             Next
         Next

@@ -3,8 +3,10 @@
 ' (Win32_DiskDrive) with one partition (Win32_DiskPartition) holding one FAT32 logical disk
 ' (Win32_LogicalDisk) whose Name is the folder's path and whose VolumeName is the folder's name (upper
 ' case, at most 11 characters), and as the Win32_Volume of that DriveLetter. Its Dismount ejects the key:
-' from then on this process no longer reports it. Queries: "SELECT * FROM Win32_DiskDrive|Win32_Volume
-' [WHERE p=v AND p LIKE 'x%' ...]" and "ASSOCIATORS OF {class.DeviceID='id'} WHERE ..."; others throw.
+' from then on this process no longer reports it. With the variable CYMELIO_USBKEY_RAW set (not empty) the
+' key is unformatted: its logical disk and volume have the FileSystem null, as WMI reports a raw partition.
+' Queries: "SELECT * FROM Win32_DiskDrive|Win32_Volume [WHERE p=v AND p LIKE 'x%' ...]" and
+' "ASSOCIATORS OF {class.DeviceID='id'} WHERE ..."; others throw.
 Imports System.Text.RegularExpressions
 
 Public Class ManagementObject
@@ -57,12 +59,13 @@ Public Class ManagementObjectSearcher
         Dim l As New List(Of ManagementObject)
         Dim dir As String = (Environment.GetEnvironmentVariable("CYMELIO_USBKEY") & "").TrimEnd("/"c)
         If dir = "" OrElse Not IO.Directory.Exists(dir) OrElse Ejected.Contains(dir) Then Return l
+        Dim fs As String = If(Environment.GetEnvironmentVariable("CYMELIO_USBKEY_RAW") <> "", Nothing, "FAT32")
         Dim label As String = IO.Path.GetFileName(dir).ToUpper
         If label.Length > 11 Then label = label.Substring(0, 11)
         Dim disk As New ManagementObject("Win32_DiskDrive", Nothing, "DeviceID", dir, "InterfaceType", "USB", "MediaLoaded", True, "MediaType", "Removable media")
         Dim part As New ManagementObject("Win32_DiskPartition", disk, "DeviceID", dir)
-        l.AddRange({disk, part, New ManagementObject("Win32_LogicalDisk", part, "DeviceID", dir, "Name", dir, "VolumeName", label, "FileSystem", "FAT32"),
-                    New ManagementObject("Win32_Volume", Nothing, "DriveLetter", dir, "Label", label, "FileSystem", "FAT32")})
+        l.AddRange({disk, part, New ManagementObject("Win32_LogicalDisk", part, "DeviceID", dir, "Name", dir, "VolumeName", label, "FileSystem", fs),
+                    New ManagementObject("Win32_Volume", Nothing, "DriveLetter", dir, "Label", label, "FileSystem", fs)})
         Return l
     End Function
 

@@ -26,6 +26,18 @@ Public Class UsbKeyTests
     End Sub
 
     <Fact>
+    Public Sub UnformattedKeyIsListedButCannotBeChosen()
+        TestEnv.Start()
+        Dim key As String = NewKey()
+        Environment.SetEnvironmentVariable("CYMELIO_USBKEY_RAW", "1")
+        Try
+            Assert.False(DiskUtils.RemovableFatUSBDisks(key).OK)
+        Finally
+            Environment.SetEnvironmentVariable("CYMELIO_USBKEY_RAW", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MnFirmwareOfTheSelectedRowIsWrittenOntoTheKey()
         TestEnv.Connected()
         Dim key As String = NewKey()
