@@ -340,12 +340,13 @@ Public Class Firmware
             Try
                 ' The hash is the 32 ASCII characters starting two bytes after the last '`' byte.
                 ' Without a '`', LastIndexOf gives -1 and reading starts at byte 1. If Bitstream
-                ' is Nothing or the range runs past the end, the exception comes before res is set
-                ' and an empty string is returned.
+                ' is Nothing, the range runs past the end or the text is not hex, an empty string
+                ' is returned.
                 res = Encoding.ASCII.GetString(Bitstream, Array.LastIndexOf(Bitstream, CByte(Asc("`"))) + 2, 32)
                 'check it
                 If System.Text.RegularExpressions.Regex.Match(res, "[^0-9a-fA-F]").Success Then Throw New Exception(My.Resources.sInvalidHash)
             Catch ex As Exception
+                res = ""
             End Try
             Return res
         End Get

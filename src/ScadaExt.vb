@@ -83,6 +83,7 @@ Public Class ScadaExt : Inherits ScadaSvc.Scada
         upload_started = True
         upload_completed = False
         upload_aborted = False
+        upload_ok = False
         percentage = 0
         m_Last_Error = Nothing
         AddHandler webClientUpload.UploadDataCompleted, AddressOf UploadCompletedHandler

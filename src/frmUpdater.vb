@@ -44,15 +44,14 @@ Public Class frmUpdater
     Friend m_USBKeyCreation As Boolean
 
     ''' <summary>
-    ''' Keyed by firmware key, so checking the same firmware for two instruments makes
-    ''' Dictionary.Add throw ArgumentException. cSels is created in Load and filled only by cmdF1,
-    ''' so this reads the last confirmed selection.
+    ''' Keyed by firmware key, so a firmware checked for two instruments is listed once. cSels is
+    ''' created in Load and filled only by cmdF1, so this reads the last confirmed selection.
     ''' </summary>
     Public ReadOnly Property SelectedFirmwares As Dictionary(Of String, Firmware)
         Get
             Dim dRet As New Dictionary(Of String, Firmware)
             For Each sel As FwSelected In cSels
-                dRet.Add(sel.Fw.Key, sel.Fw)
+                dRet(sel.Fw.Key) = sel.Fw
             Next
             Return dRet
         End Get

@@ -228,7 +228,7 @@ Module modUpdate
         ret = (AllowDownversioning Or (fw.ForceDowngrade And New DeviceVersion(I.FPGAVersion) > fwVer) OrElse fw.ForceUpdate OrElse (I.FPGAVersion <> "" AndAlso CInt(I.FPGAVersion) < CInt(fw.Version))) OrElse I.IsBootloader
         applyRestriction = I.FPGAVersion = fw.Version
       Case FirmwareIds.Bootloader
-        ret = (AllowDownversioning Or (fw.ForceDowngrade And New DeviceVersion(I.BootloaderVersion) > fwVer) OrElse fw.ForceUpdate OrElse I.BootloaderVersion <> "")
+        ret = (AllowDownversioning Or (fw.ForceDowngrade And New DeviceVersion(I.BootloaderVersion) > fwVer) OrElse fw.ForceUpdate OrElse (I.BootloaderVersion <> "" AndAlso New DeviceVersion(I.BootloaderVersion) < fwVer))
         applyRestriction = I.BootloaderVersion = fw.Version And IsSupervisor
       Case Else
         ret = True
@@ -466,12 +466,12 @@ Module modUpdate
   'Return FALSE on upgrade aborted
   Public Function AbortUpdate() As Boolean
 
-    ' The abort is deferred only when the current index is above zero and that process is RackVM.
+    ' The abort is deferred only when a process is running and it is RackVM.
     ' In that case the flag is read when the process ends and again after validation. In every
     ' other case the service is asked to abort, and a 45 s timer forces cleanup if the Aborted
     ' state never arrives.
     Try
-      If current_update_process > 0 And current_update_process < UpdateProcesses.Count AndAlso
+      If current_update_process >= 0 And current_update_process < UpdateProcesses.Count AndAlso
           UpdateProcesses(current_update_process).Firmware.FirmwareId = FirmwareIds.RackVM Then
         AbortByUser_Pending = True
       Else
@@ -669,6 +669,7 @@ Module modUpdate
     scada.UpdateAbortReset()
     AbortByUser_Pending = False
     m_Error = eUpdateError.None
+    m_KilledScada = False
     ' StopUpdate disposes the timers, so each run needs new ones. Assigning a new object to a
     ' WithEvents field rewires the Handles clause to it.
     If tmr_update_statemachine IsNot Nothing Then

@@ -97,6 +97,46 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub UploadCancelledAfterASuccessfulOneIsReportedFailed()
+        TestEnv.Connected()
+        InitScadaSoap()
+        Dim b As Byte() = File.ReadAllBytes(Path.Combine(PkgDir, "bn_main.bsupd"))
+        Assert.True(ScadaObject.UploadFile(b))
+        ' Cancelled as soon as it has started, as the updater's F2 cancels it.
+        Assert.False(ScadaObject.UploadFile(b, Sub(p) ScadaObject.CancelLastPendingMethod()))
+    End Sub
+
+    <Fact>
+    Public Sub BootloaderOfTheInstalledVersionIsNotQueued()
+        Dim frm As frmMain = TestEnv.Connected()
+        Dim td As VMInstruments.Instrument = cDevsStrums("TD1")
+        Dim fw As New Firmware With {.Instrument = "TD", .FirmwareId = FirmwareIds.Bootloader, .Version = td.BootloaderVersion}
+        AddFirmwaresForInstrument(New Dictionary(Of String, Firmware) From {{fw.Key, fw}}, td, False)
+        Assert.Equal(CymeLio.My.Resources.sFwAlreadyUpToDate, frm.lstStrums.Items("TD1").SubItems(LST_COL_STS).Text)
+    End Sub
+
+    <Fact>
+    Public Sub PanelFirmwareForAnotherDisplayIsNotListed()
+        ' Panel 2's display is IMX6; a firmware in VMSim's package layout (ScadaHttp.vb) for a TFT one.
+        TestEnv.Connected()
+        SelectOnly("PA2")
+        Dim b As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("BSUPD1" & vbLf & "instrument=PA" & vbLf & "version=12.1.220301" & vbLf &
+                                                                "firmware_id=1" & vbLf & "display=TFT" & vbLf & "section=app,0x0,256" & vbLf))
+        b.AddRange(New Byte(1024 + 256 - b.Count - 1) {})
+        b.AddRange(Text.Encoding.ASCII.GetBytes("`=" & BitConverter.ToString(Security.Cryptography.MD5.Create.ComputeHash(b.ToArray)).Replace("-", "")))
+        Dim f As String = Path.Combine(PkgDir, "pa_tft.bsupd")
+        File.WriteAllBytes(f, b.ToArray)
+        InitScadaSoap()
+        PopulateAvailableFirmwares(f)
+        Assert.Single(AvailableFirmwares)
+        Using dlg As New frmUpdater
+            dlg.Show()
+            Assert.Equal(0, dlg.lstStrums.Items.Count)
+            dlg.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RequisiteNotMetLocksTheRowForAUserNotForASupervisor()
         ' TD1's bootloader is 301.2.210419; its firmware needs (VBOOT>=302.0.220101)&(VFW>=12.0.210101).
         TestEnv.Connected()
