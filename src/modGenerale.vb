@@ -150,11 +150,10 @@ Module modGenerale
         Dim iRet As UInt16 = 0
         Dim sCheck As String = ""
         If sr.Length = 2 Then
-            sCheck = sr(CInt(".BSz15")).Trim
-            ' The first digit pair goes to bits 12 and up and bits 9 and up, the second to bits 4
-            ' and up and 0 and up. Example: "1234" gives 4096 + 1024 + 48 + 4 = 5172, which
-            ' DecodeHM shows as "1434".
-            iRet = CType(((CType(Val(sCheck.Substring(0, 2)), Long) \ 10) << 12) + (CType(Val(sCheck.Substring(0, 2)) Mod 10, Long) << 9), UInt16)
+            sCheck = sr(1).Trim
+            ' Each digit takes a hex digit, the inverse of DecodeHM. Example: "1234" gives 4096 +
+            ' 512 + 48 + 4 = 4660 (&H1234), which DecodeHM shows as "1234".
+            iRet = CType(((CType(Val(sCheck.Substring(0, 2)), Long) \ 10) << 12) + (CType(Val(sCheck.Substring(0, 2)) Mod 10, Long) << 8), UInt16)
             iRet += ((CType(Val(sCheck.Substring(2, 2)), Long) \ 10) << 4) + Val(sCheck.Substring(2, 2)) Mod 10
         End If
         Return iRet
@@ -576,15 +575,16 @@ Module modGenerale
                     ' The command is wrapped in Cr on both sides before sending.
                     cTcp.GetStream.Write(Text.Encoding.UTF8.GetBytes(cmd), 0, cmd.Length)
                     ' DoEvents keeps the UI pumping while polling every 100 ms for the first reply
-                    ' bytes.
-                    While Not cTcp.GetStream.DataAvailable
+                    ' bytes, for up to 10 s; with no reply the result is empty.
+                    Dim tLimit As Date = Now.AddMilliseconds(10000)
+                    While Not cTcp.GetStream.DataAvailable AndAlso Now < tLimit
                         My.Application.DoEvents()
                         Threading.Thread.Sleep(100)
                     End While
                     Dim bArr(cTcp.Available - 1) As Byte
                     While cTcp.Available > 0
-                        cTcp.GetStream.Read(bArr, 0, bArr.Length)
-                        strRet &= Text.Encoding.UTF8.GetString(bArr)
+                        Dim iRead As Integer = cTcp.GetStream.Read(bArr, 0, bArr.Length)
+                        strRet &= Text.Encoding.UTF8.GetString(bArr, 0, iRead)
                         My.Application.DoEvents()
                         ' The 200 ms pause gives further data time to arrive. The loop ends when
                         ' nothing is pending after a pause.

@@ -72,6 +72,34 @@ Public Class ConnectTests
         l.Stop()
     End Function
 
+    ''' <summary>
+    ''' The Telnet query of an older panel's display type.
+    ''' </summary>
+    <Fact>
+    Public Sub TelnetReplyInTwoPartsIsReadWholeAndASilentPeerEndsEmpty()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        ' After the command, the reply comes in two parts, the second shorter.
+        Dim peer = Threading.Tasks.Task.Run(Sub()
+                                                Using p As TcpClient = l.AcceptTcpClient()
+                                                    Dim cmd(99) As Byte
+                                                    p.GetStream.Read(cmd, 0, cmd.Length)
+                                                    p.GetStream.Write(Text.Encoding.ASCII.GetBytes("ABCDEF"), 0, 6)
+                                                    Threading.Thread.Sleep(150)
+                                                    p.GetStream.Write(Text.Encoding.ASCII.GetBytes("XY"), 0, 2)
+                                                    Threading.Thread.Sleep(1000)
+                                                End Using
+                                            End Sub)
+        Assert.Equal("ABCDEFXY", GetStringByTelnet("127.0.0.1", port, "cat"))
+        peer.Wait()
+        ' A peer that takes the connection (the listener's backlog) and never answers.
+        Dim silent = Threading.Tasks.Task.Run(Function() GetStringByTelnet("127.0.0.1", port, "cat"))
+        Assert.True(silent.Wait(20000))
+        Assert.Equal("", silent.Result)
+        l.Stop()
+    End Sub
+
     <Fact>
     Public Sub ReplyWithWrongChecksumOrLengthIsAnError()
         Assert.Equal(eBck_Result.OK, PollAnsweredWith({0, 0}, 0))

@@ -70,6 +70,8 @@ Public Class StartTests
         Assert.True(New DeviceVersion("12.0.210512") > New DeviceVersion("12.0.210511"))
         Assert.True(New DeviceVersion("12.0.210511") = New DeviceVersion("12.0.210511"))
         Assert.True(New DeviceVersion("120.210511") >= New DeviceVersion("12.0.210511"))
+        ' The build time part: its digits as hex digits, as DecodeHM shows them.
+        Assert.Equal(&H1234US, EncodeMainBuild("1.2.120317 1234"))
     End Sub
 
     <Fact>
