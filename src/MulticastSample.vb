@@ -566,7 +566,8 @@ Friend Class MulticastSample
         ReDim stcResponse.eth(0).mac_address(5)
         ReDim stcResponse.eth(1).mac_address(5)
 
-        While Not m_bw.CancellationPending
+        ' The worker's own flag: after StopListener and StartListener m_bw is the next worker.
+        While Not CType(sender, System.ComponentModel.BackgroundWorker).CancellationPending
             Dim RecvCount As Integer
             For i = 0 To m_IP_JoinGroup.Length - 1
                 If (m_bSelectedNet(i)) Then

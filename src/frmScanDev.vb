@@ -106,7 +106,7 @@ Public Class frmScanDev
 
             InitMulticast()
         Catch ex As Exception
-
+            LogEvent(ex)
         End Try
 
     End Sub
@@ -144,6 +144,12 @@ Public Class frmScanDev
     End Sub
 
     Private Sub NewDevice(ByVal Device As stc_ResponseFrame) Handles MC.onNewDevice
+        ' Replies come on the listener's thread; m_aDevice is kept on the form's thread, where
+        ' cmdF1 resets it, so the rows stay in step with it.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New Delegate_ListViewItem_Add(AddressOf NewDevice), Device)
+            Return
+        End If
 
         Dim Cont As Integer = 0
         Dim bTrovato As Boolean = False
@@ -184,8 +190,8 @@ Public Class frmScanDev
     Public Delegate Sub Delegate_ListViewItem_Add(ByVal Item As stc_ResponseFrame)
     Private Sub AddDevice(ByVal Device As stc_ResponseFrame)
         If Me.InvokeRequired Then
-            ' Device events can arrive off the UI thread, so the row is queued to the form's
-            ' thread, while m_aDevice has already been updated in the caller.
+            ' NewDevice calls it on the form's thread; from any other thread the row is queued to
+            ' the form's thread.
             Me.BeginInvoke(New Delegate_ListViewItem_Add(AddressOf AddDevice), Device)
         Else '' must in main thread of controls
 
@@ -313,6 +319,8 @@ Public Class frmScanDev
         Dim font As Font = New Font("Arial", 8, FontStyle.Bold)
 
         e.Graphics.DrawString(e.Header.Text, font, Brushes.Black, e.Bounds, format)
+        font.Dispose()
+        format.Dispose()
 
     End Sub
 

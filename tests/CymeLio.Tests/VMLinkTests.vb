@@ -71,6 +71,26 @@ Public Class VMLinkTests
     End Sub
 
     <Fact>
+    Public Sub SearchAfterStopAndStartGivesWholeReplies()
+        ' F2 then F1: the stopped listener ends (its last receive times out within 800 ms). On a pool
+        ' thread: the new listener holds an operation of its caller's synchronization context, which
+        ' xunit's would wait for.
+        Threading.Tasks.Task.Run(Sub()
+                                     MC.StopListener()
+                                     MC.StartListener()
+                                 End Sub).Wait()
+        Threading.Thread.Sleep(1000)
+        For i As Integer = 1 To 3
+            MC.Sender()
+            For j As Integer = 1 To 2
+                Dim r As stc_ResponseFrame
+                Assert.True(Found.TryTake(r, 3000))
+                Assert.Equal("0:A:1B:2C:3D:4E", r.eth(0).sMacAddres)
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SignalOnTurnsTheBlinkOnInTheNextReply()
         Dim mac As String = Search().eth(0).sMacAddres
         MC.Signal(mac, 1)
