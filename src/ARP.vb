@@ -41,13 +41,6 @@ Public Class ARP
         Dim nInterfaces As Integer
         Dim y As IntPtr = IntPtr.Zero
         Dim col As New List(Of Arp)
-        GetNumberOfInterfaces(nInterfaces)
-        If (nInterfaces > 0) Then
-            For index = 0 To nInterfaces - 1
-                ' The flush runs before the read, so entries it removes do not appear in the list.
-                FlushIpNetTable(index)
-            Next
-        End If
         ' This first call passes a null buffer and only reports the needed size in dwSize. The
         ' second call fills the buffer; if that call fails, the list comes back empty.
         retVal = GetIpNetTable(IntPtr.Zero, dwSize, 0)
@@ -67,9 +60,8 @@ Public Class ARP
                     Dim IP As String = New System.Net.IPAddress(poRow.dwAddr).ToString
                     Dim hexaDecimalMacAddress As New StringBuilder("")
                     If (Not poRow.mac Is Nothing) Then
-                        ' This always emits all eight bytes (16 hex digits), whatever
-                        ' dwPhysAddrLen holds.
-                        For cpt = 0 To 7
+                        ' Only the dwPhysAddrLen bytes of the address (six for Ethernet).
+                        For cpt = 0 To poRow.dwPhysAddrLen - 1
                             hexaDecimalMacAddress.Append(poRow.mac(cpt).ToString("X2"))
                         Next
                     End If
@@ -80,6 +72,14 @@ Public Class ARP
         End If
         'Finally, free the allocated memory
         Marshal.FreeCoTaskMem(y)
+        GetNumberOfInterfaces(nInterfaces)
+        If (nInterfaces > 0) Then
+            For index = 0 To nInterfaces - 1
+                ' The flush runs after the read, so the list has the entries and the next call
+                ' only those learned since.
+                FlushIpNetTable(index)
+            Next
+        End If
 
         Return col
     End Function

@@ -272,7 +272,7 @@ Public Class ClassAliveIPAddress : Implements IDisposable
                     Try
                         Dim arpList = ARP.List()
                         If arpList.Exists(Function(cl) cl.IP = m_ipAddress) Then
-                            m_MacAddress = ARP.List().Find(Function(cl) cl.IP = m_ipAddress).MAC
+                            m_MacAddress = arpList.Find(Function(cl) cl.IP = m_ipAddress).MAC
                         End If
                     Catch ex As Exception
 
@@ -300,6 +300,7 @@ Public Class ClassAliveIPAddress : Implements IDisposable
             End If
         Catch ex As Exception
             newState = eStatusConnection.Disconnected
+            m_socket.Close()
         End Try
 
 
@@ -327,7 +328,10 @@ Public Class ClassAliveIPAddress : Implements IDisposable
 
         ' One-shot timer, recreated after every probe, so a tick never overlaps a probe; with
         ' m_StopPending set no further tick is scheduled.
-        If Not m_StopPending Then m_timerAlive = New Threading.Timer(AddressOf m_timerAlive_Tick, Nothing, 500, Threading.Timeout.Infinite)
+        ' The lock keeps Stop and Dispose from slipping between the test and the new timer.
+        SyncLock m_Ports
+            If Not m_StopPending Then m_timerAlive = New Threading.Timer(AddressOf m_timerAlive_Tick, Nothing, 500, Threading.Timeout.Infinite)
+        End SyncLock
 
 
     End Sub
@@ -390,12 +394,12 @@ Public Class ClassAliveIPAddress : Implements IDisposable
             End If
         End If
 
-        ' TimeOut ends polling: no probe is started and the timer is disposed. While a probe is
-        ' pending no second one is started.
+        ' TimeOut ends polling: no probe is started and the timer is disposed (OnTimeOutConnection
+        ' came through EventFilter with the change to TimeOut). While a probe is pending no second
+        ' one is started.
         If Not m_stateConnection = eStatusConnection.TimeOut AndAlso Not m_ConnectionPending Then
             CheckConnection()
         ElseIf m_stateConnection = eStatusConnection.TimeOut Then
-            RaiseEvent OnTimeOutConnection(Me, m_ipAddress, m_portAddress)
             m_timerAlive.Dispose()
         End If
 
@@ -403,8 +407,9 @@ Public Class ClassAliveIPAddress : Implements IDisposable
     End Sub
 
     Public Sub Start()
-        CheckConnection()
+        ' Cleared before the probe, so its callback schedules the next tick after a Stop.
         m_StopPending = False
+        CheckConnection()
     End Sub
     ''' <summary>
     ''' riavvia il contatore
@@ -422,8 +427,10 @@ Public Class ClassAliveIPAddress : Implements IDisposable
         ' pending probe's callback from scheduling a new tick.
         m_stateConnection = eStatusConnection.UnKnown
         RaiseEvent OnChangeState(Me, m_stateConnection)
-        If m_timerAlive IsNot Nothing Then m_timerAlive.Dispose()
-        m_StopPending = True
+        SyncLock m_Ports
+            m_StopPending = True
+            If m_timerAlive IsNot Nothing Then m_timerAlive.Dispose()
+        End SyncLock
     End Sub
 
 
@@ -496,6 +503,9 @@ Public Class ClassAliveIPAddress : Implements IDisposable
             Return m_portAddress
         End Get
         Set(ByVal value As Integer)
+            ' A port not watched yet takes the place of the old default port in m_Ports, which the
+            ' probe callback looks up.
+            If Not m_Ports.Exists(Function(p) p.PortNumber = value) Then m_Ports(m_Ports.FindIndex(Function(p) p.PortNumber = m_portAddress)) = New PortStatus(value)
             m_portAddress = value
         End Set
     End Property
@@ -509,8 +519,10 @@ Public Class ClassAliveIPAddress : Implements IDisposable
             If disposing Then
                 ' Set before disposing so a probe callback still in flight does not create a new
                 ' timer.
-                m_StopPending = True
-                If m_timerAlive IsNot Nothing Then m_timerAlive.Dispose()
+                SyncLock m_Ports
+                    m_StopPending = True
+                    If m_timerAlive IsNot Nothing Then m_timerAlive.Dispose()
+                End SyncLock
             End If
 
         End If

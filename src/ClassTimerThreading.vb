@@ -25,6 +25,8 @@ Public Class ClassTimerThreading
             m_form = New Form
             m_form.Visible = False
             m_form.ShowInTaskbar = False
+            ' Reading Handle creates it on this thread, so TimerTick can Invoke the hidden form.
+            Dim hWnd As IntPtr = m_form.Handle
         End If
     End Sub
     Sub New(ByVal frm As Control)
@@ -32,12 +34,12 @@ Public Class ClassTimerThreading
         m_form = frm
     End Sub
     Private Sub onTick(sender As Object, e As EventArgs)
-        ' Overlapping ticks are dropped rather than queued while a Tick handler is still running.
-        Static SemaphorePage As Boolean
-        If m_enabled And Not SemaphorePage Then
-            SemaphorePage = True
+        ' Overlapping ticks are dropped rather than queued while a Tick handler is still running;
+        ' the flag is taken in one step, so two pool threads cannot both pass.
+        Static SemaphorePage As Integer
+        If m_enabled AndAlso Interlocked.CompareExchange(SemaphorePage, 1, 0) = 0 Then
             RaiseEvent Tick(sender, e)
-            SemaphorePage = False
+            SemaphorePage = 0
         End If
 
     End Sub

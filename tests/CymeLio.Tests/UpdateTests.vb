@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
 Imports CymeLio
 Imports CustDrawListViews
 
@@ -47,6 +49,48 @@ Public Class UpdateTests
             Return String.Join("|", ans.Shown)
         End Using
     End Function
+
+    Private Shared Sub WaitUntil(cond As Func(Of Boolean), ms As Integer)
+        Dim limit As Date = Now.AddMilliseconds(ms)
+        Do Until cond() OrElse Now > limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub InteractiveTimerTicksOnTheThreadThatMadeIt()
+        Dim tickThread As Integer = -1
+        Using t As New ClassTimerThreading(True) With {.Interval = 50}
+            AddHandler t.Tick, Sub() tickThread = Threading.Thread.CurrentThread.ManagedThreadId
+            t.Enabled = True
+            WaitUntil(Function() tickThread <> -1, 3000)
+        End Using
+        Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, tickThread)
+    End Sub
+
+    ''' <summary>
+    ''' The poll of a panel that reboots to update (ClassAliveIPAddress on the SCADA service port), here with a
+    ''' timeout of 1 s.
+    ''' </summary>
+    <Fact>
+    Public Sub PanelPollOnAPortSetLaterConnectsThenTimesOutOnce()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim timeouts As Integer
+        Using poll As New ClassAliveIPAddress("127.0.0.1", FreePort(), False, 1)
+            AddHandler poll.OnTimeOutConnection, Sub() Threading.Interlocked.Increment(timeouts)
+            poll.Port = CType(l.LocalEndpoint, IPEndPoint).Port
+            poll.Start()
+            WaitUntil(Function() poll.State <> ClassAliveIPAddress.eStatusConnection.UnKnown, 3000)
+            Assert.Equal(ClassAliveIPAddress.eStatusConnection.Connected, poll.State)
+            ' The panel goes away and does not come back.
+            l.Stop()
+            WaitUntil(Function() poll.State = ClassAliveIPAddress.eStatusConnection.TimeOut, 8000)
+            Threading.Thread.Sleep(1000)
+        End Using
+        Assert.Equal(1, timeouts)
+    End Sub
 
     <Fact>
     Public Sub UpdateFromSamplePackageFinishesAndRescanShowsNewVersion()
