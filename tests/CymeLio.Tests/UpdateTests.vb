@@ -167,7 +167,7 @@ Public Class UpdateTests
         Dim b As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("BSUPD1" & vbLf & "instrument=PA" & vbLf & "version=12.1.220301" & vbLf &
                                                                 "firmware_id=1" & vbLf & "display=TFT" & vbLf & "section=app,0x0,256" & vbLf))
         b.AddRange(New Byte(1024 + 256 - b.Count - 1) {})
-        b.AddRange(Text.Encoding.ASCII.GetBytes("`=" & BitConverter.ToString(Security.Cryptography.MD5.Create.ComputeHash(b.ToArray)).Replace("-", "")))
+        b.AddRange(Text.Encoding.ASCII.GetBytes("`=" & BitConverter.ToString(System.Security.Cryptography.MD5.Create.ComputeHash(b.ToArray)).Replace("-", "")))
         Dim f As String = Path.Combine(PkgDir, "pa_tft.bsupd")
         File.WriteAllBytes(f, b.ToArray)
         InitScadaSoap()
