@@ -52,7 +52,12 @@ Module ScadaHttp
 
     Private Sub Serve(c As HttpListenerContext)
         Dim m As New MemoryStream
-        c.Request.InputStream.CopyTo(m)
+        Try
+            c.Request.InputStream.CopyTo(m)
+        Catch ex As IOException
+            ' The client dropped its request (a cancelled upload): nothing to answer.
+            Return
+        End Try
         Dim r As String = Nothing
         Try
             SyncLock S
