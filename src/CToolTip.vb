@@ -219,6 +219,8 @@ Public Class CToolTip
                     Exit Do
                 End If
             Loop
+            g.Dispose()
+            bmp.Dispose()
             ' Base call; this registers the control with the underlying ToolTip.
             MyBase.SetToolTip(__c.Ctl, C)
             Debug.Print("Tooltip set: " & __c.Ctl.Name & " " & C)
@@ -484,7 +486,7 @@ Public Class CToolTip
     Dim m_bAutoSize As Boolean = True
     ''' <summary>
     ''' Shared fields hold one value for every CToolTip in the process. A setter on one instance
-    ''' affects all of them, and each New resets the fonts and background image for all.
+    ''' affects all of them, and each New resets the colors, fonts and background image for all.
     ''' </summary>
     Dim Shared m_sTTT As String = String.Empty
     Dim Shared m_sTTM As String = String.Empty
@@ -533,10 +535,6 @@ Public Class CToolTip
 
         Dim g As Graphics = e.Graphics
 
-        BackColor = Color.LightGray
-        m_iClr_Msg = Color.Black
-        m_iClr_Tit = Color.Black
-        m_iClr_Key = Color.Black
         ' Later placeholder measurements use the font the base draws with; before the first draw
         ' it is MessageBoxFont.
         m_cFnt_Sys = CType(e.Font.Clone, Font)
@@ -548,9 +546,11 @@ Public Class CToolTip
             ' Immagine di sfondo (dimensione fittata al tooltip reale)
             If Not m_cBGI Is Nothing Then
                 ' Stretched to the entry's computed size, not to e.Bounds.
-                Dim BGResized As Bitmap = CType(m_cBGI.Clone, Bitmap)
-                BGResized = ResizeBitmap(BGResized, __c.Loc.rTot.Width, __c.Loc.rTot.Height)
+                Dim BGClone As Bitmap = CType(m_cBGI.Clone, Bitmap)
+                Dim BGResized As Bitmap = ResizeBitmap(BGClone, __c.Loc.rTot.Width, __c.Loc.rTot.Height)
                 g.DrawImage(BGResized, 0, 0)
+                BGResized.Dispose()
+                BGClone.Dispose()
             End If
 
             ' Drawn after the background image so the border stays visible.
@@ -560,12 +560,14 @@ Public Class CToolTip
                 g.DrawImageUnscaled(__c.Img, __c.Loc.Img.X, __c.Loc.Img.Y)
             End If
 
-            ' Trim(vbLf) removes only leading and trailing line feeds.
-            g.DrawString(__c.Tit.Trim(vbLf), m_cFnt_Tit, New SolidBrush(m_iClr_Tit), __c.Loc.Tit.X, __c.Loc.Tit.Y)
-            g.DrawString(__c.Key.Trim(vbLf), m_cFnt_Key, New SolidBrush(m_iClr_Key), __c.Loc.Key.X, __c.Loc.Key.Y)
-            ' The separator appears only with a key, though the layout width always reserves it.
-            If __c.Key <> "" Then __s = " - " & __c.Msg Else __s = __c.Msg
-            g.DrawString(__s.Trim(vbLf), m_cFnt_Msg, New SolidBrush(m_iClr_Msg), __c.Loc.Msg.X, __c.Loc.Msg.Y)
+            Using bTit As New SolidBrush(m_iClr_Tit), bKey As New SolidBrush(m_iClr_Key), bMsg As New SolidBrush(m_iClr_Msg)
+                ' Trim(vbLf) removes only leading and trailing line feeds.
+                g.DrawString(__c.Tit.Trim(vbLf), m_cFnt_Tit, bTit, __c.Loc.Tit.X, __c.Loc.Tit.Y)
+                g.DrawString(__c.Key.Trim(vbLf), m_cFnt_Key, bKey, __c.Loc.Key.X, __c.Loc.Key.Y)
+                ' The separator appears only with a key, though the layout width always reserves it.
+                If __c.Key <> "" Then __s = " - " & __c.Msg Else __s = __c.Msg
+                g.DrawString(__s.Trim(vbLf), m_cFnt_Msg, bMsg, __c.Loc.Msg.X, __c.Loc.Msg.Y)
+            End Using
 
         Catch ex As Exception
             DebugAssert(ex)
@@ -587,6 +589,10 @@ Public Class CToolTip
         ' moving between controls.
         InitialDelay = 1
         ReshowDelay = 500
+        BackColor = Color.LightGray
+        m_iClr_Msg = Color.Black
+        m_iClr_Tit = Color.Black
+        m_iClr_Key = Color.Black
         m_cBGI = Nothing
         ShowAlways = False
         m_cFnt_Msg = New System.Drawing.Font("Arial", FONT_SIZE, System.Drawing.FontStyle.Regular)

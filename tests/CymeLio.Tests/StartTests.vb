@@ -112,4 +112,27 @@ Public Class StartTests
             Assert.Contains("pipe test line", reader.ReadLine())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ToolTipDrawKeepsItsColors()
+        Dim frm As frmMain = TestEnv.MainForm()
+        Dim drawn As Boolean = False
+        AddHandler g_cTT.Draw, Sub() drawn = True
+        g_cTT.TitleColor = Color.Red
+        g_cTT.BackColor = Color.White
+        Try
+            g_cTT.Show("x", frm.cmdF10)
+            Dim t As DateTime = DateTime.Now.AddSeconds(5)
+            Do Until drawn OrElse DateTime.Now > t
+                Application.DoEvents()
+            Loop
+            Assert.True(drawn)
+            Assert.Equal(Color.Red, g_cTT.TitleColor)
+            Assert.Equal(Color.White, g_cTT.BackColor)
+        Finally
+            g_cTT.Hide(frm.cmdF10)
+            g_cTT.TitleColor = Color.Black
+            g_cTT.BackColor = Color.LightGray
+        End Try
+    End Sub
 End Class
