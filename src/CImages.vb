@@ -105,9 +105,8 @@ Public Class CImage
         End Using
         'Depot
         newImg.Dispose()
-        ' GetHicon makes a separate handle, so bmp can be disposed; the returned Icon does not own
-        ' that handle.
-        Dim TmpIco As Icon = Global.System.Drawing.Icon.FromHandle(bmp.GetHicon)
+        ' The returned Icon owns a handle of its own, so bmp can be disposed.
+        Dim TmpIco As Icon = IconFromBitmap(bmp)
         bmp.Dispose()
         Return TmpIco
     End Function

@@ -96,9 +96,9 @@ Module ModuleIcon
                     g.DrawEllipse(New Pen(BordCol, Border), Rect)
                 End If
             Case eModeRectangle.Triangle
-                ' The apex is at top centre. The vertices are measured from (0,0), not from
-                ' Rect.Location, and the border is not inset.
-                Dim pts As PointF() = {New Point(Rect.Width / 2, 0), New Point(Rect.Width, Rect.Height), New Point(0, Rect.Height)}
+                ' The apex is at top centre. The vertices are measured from Rect.Location, and the
+                ' border is not inset.
+                Dim pts As PointF() = {New PointF(Rect.X + Rect.Width / 2, Rect.Y), New PointF(Rect.Right, Rect.Bottom), New PointF(Rect.X, Rect.Bottom)}
                 g.FillPolygon(New SolidBrush(BackColor), pts)
                 If Border > 0 Then
                     g.DrawPolygon(New Pen(BordCol, Border), pts)
@@ -137,31 +137,30 @@ Module ModuleIcon
 
     ''' <summary>
     ''' Builds a rounded rectangle from four corner circles plus two overlapping bars. For 40x30
-    ''' with Diameter 8, the circles sit at (0,0), (32,0), (0,22) and (32,22), and the bars are
-    ''' 40x22 at (0,4) and 32x30 at (4,0). Positions are measured from (0,0); Rect.Location is not
-    ''' used.
+    ''' at (0,0) with Diameter 8, the circles sit at (0,0), (32,0), (0,22) and (32,22), and the
+    ''' bars are 40x22 at (0,4) and 32x30 at (4,0). Positions are measured from Rect.Location.
     ''' </summary>
     Public Sub DrawRoundedFillRectangle(ByVal g As Graphics, ByVal Rect As RectangleF, ByVal Diameter As Single, ByVal FillColor As Color)
         Dim ctRect As New RectangleF(Rect.Location, New SizeF(Diameter, Diameter))
         Dim bsh As New SolidBrush(FillColor)
-        ctRect.Location = New PointF(0, 0)
+        ctRect.Location = New PointF(Rect.X, Rect.Y)
         g.FillEllipse(bsh, ctRect)
-        ctRect.Location = New PointF(Rect.Width - Diameter, 0)
+        ctRect.Location = New PointF(Rect.Right - Diameter, Rect.Y)
         g.FillEllipse(bsh, ctRect)
-        ctRect.Location = New PointF(0, Rect.Height - Diameter)
+        ctRect.Location = New PointF(Rect.X, Rect.Bottom - Diameter)
         g.FillEllipse(bsh, ctRect)
-        ctRect.Location = New PointF(Rect.Width - Diameter, Rect.Height - Diameter)
+        ctRect.Location = New PointF(Rect.Right - Diameter, Rect.Bottom - Diameter)
         g.FillEllipse(bsh, ctRect)
 
         Dim RectFill As RectangleF
 
         RectFill = Rect
-        RectFill.Location = New PointF(0, Diameter / 2)
+        RectFill.Location = New PointF(Rect.X, Rect.Y + Diameter / 2)
         RectFill.Size = New SizeF(Rect.Width, Rect.Height - Diameter)
         g.FillRectangle(bsh, RectFill)
 
         RectFill = Rect
-        RectFill.Location = New PointF(Diameter / 2, 0)
+        RectFill.Location = New PointF(Rect.X + Diameter / 2, Rect.Y)
         RectFill.Size = New SizeF(Rect.Width - Diameter, Rect.Height)
         g.FillRectangle(bsh, RectFill)
 
@@ -177,14 +176,16 @@ Module ModuleIcon
             Select Case Align
                 Case eModeTextAlign.Top
                     Dim bmTmp As New Bitmap(Pic.Width, Pic.Height)
-                    ' SetImageIcon replaces bmTmp through ByRef, so the bitmap shown is the one it
-                    ' builds, IcoSize.Width wide. The point only matters if it rescales.
-                    SetImageIcon(bmTmp, Ico, New Point((Pic.Width - IcoSize.Width) / 2, 0), bmOut.Size.Width)
+                    ' SetImageIcon replaces bmOut through ByRef with the icon, at most IcoSize.Width
+                    ' wide, which is then drawn at the top centre of the box-sized bmTmp.
+                    SetImageIcon(bmOut, Ico, New Point(0, 0), bmOut.Size.Width)
+                    DrawImageToImage(bmTmp, bmOut, New Point((Pic.Width - bmOut.Width) / 2, 0))
                     bmOut = bmTmp
 
                 Case eModeTextAlign.Botton
                     Dim bmTmp As New Bitmap(Pic.Width, Pic.Height)
-                    SetImageIcon(bmTmp, Ico, New Point((Pic.Width - IcoSize.Width) / 2, Pic.Height - IcoSize.Height), bmOut.Size.Width)
+                    SetImageIcon(bmOut, Ico, New Point(0, 0), bmOut.Size.Width)
+                    DrawImageToImage(bmTmp, bmOut, New Point((Pic.Width - bmOut.Width) / 2, Pic.Height - bmOut.Height))
                     bmOut = bmTmp
 
                 Case Else
@@ -297,10 +298,24 @@ Module ModuleIcon
     ' ***************************************************************
     Public Function NewColorIcon(Col As Color, Size As Size, ForeColor As Color, Optional Text As String = "", Optional Font As Font = Nothing) As Icon
 
-        ' Icon.FromHandle does not own the handle created by GetHicon, so disposing the returned
-        ' Icon does not release it.
-        Dim NewColIcon As Icon = Icon.FromHandle(NewColorImage(Col, Size, ForeColor, Text, Font).GetHicon)
-        Return NewColIcon
+        ' The returned Icon owns its own handle; the bitmap and the handle GetHicon made are released.
+        Using bmp As Bitmap = NewColorImage(Col, Size, ForeColor, Text, Font)
+            Dim NewColIcon As Icon = IconFromBitmap(bmp)
+            Return NewColIcon
+        End Using
+    End Function
+
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
+    ''' <summary>
+    ''' An Icon of the bitmap that owns its handle, so disposing or collecting it releases the
+    ''' handle. The handle GetHicon makes for it is destroyed on Windows; Mono's user32 has no
+    ''' DestroyIcon.
+    ''' </summary>
+    Public Function IconFromBitmap(bmp As Bitmap) As Icon
+        Dim hIcon As IntPtr = bmp.GetHicon
+        IconFromBitmap = CType(Icon.FromHandle(hIcon).Clone, Icon)
+        If Environment.OSVersion.Platform <> PlatformID.Unix Then DestroyIcon(hIcon)
     End Function
 
     Public Function NewColorImage(Col As Color) As Bitmap
@@ -386,8 +401,8 @@ Module ModuleIcon
             'the ratio
             Dim Ratio As Single = (cImg.Width / cImg.Height)
 
-            'set proportionality height
-            dSize.Height = (dSize.Width / Ratio)
+            'set proportionality height, or width when the image is relatively taller
+            If dSize.Width / Ratio > dSize.Height Then dSize.Width = (dSize.Height * Ratio) Else dSize.Height = (dSize.Width / Ratio)
         End If
 
         ' When the drawn size differs from the canvas, it is centred. For example, a 200x100

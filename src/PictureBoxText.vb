@@ -236,9 +236,12 @@ Public Class PictureBoxText
                 Else
                     bmScale = ModuleIcon.GetRescaledImage(value, Width, Height, New Point(0, 0))
                 End If
-                m_Icon = Icon.FromHandle(bmScale.GetHicon)
+                m_Icon = ModuleIcon.IconFromBitmap(bmScale)
+                bmScale.Dispose()
             Else
                 m_image = Nothing
+                ' Without an image the badge is drawn again.
+                m_Icon = Nothing
             End If
             m_RefreshIcon = True
             Invalidate()
@@ -252,6 +255,8 @@ Public Class PictureBoxText
         Set(value As Icon)
             If ((m_Icon Is Nothing) OrElse (Not m_Icon.Equals(value))) Then
                 m_Icon = value
+                ' The icon replaces the image, so a resize no longer rebuilds the icon from it.
+                m_image = Nothing
                 m_RefreshIcon = True
                 Me.Invalidate()
             End If
@@ -269,7 +274,8 @@ Public Class PictureBoxText
                 bmScale = ModuleIcon.GetRescaledImage(m_image, Width, Height, New Point(0, 0))
             End If
 
-            m_Icon = Icon.FromHandle(bmScale.GetHicon)
+            m_Icon = ModuleIcon.IconFromBitmap(bmScale)
+            bmScale.Dispose()
         End If
 
         ' Any resize rebuilds the icon image on the next paint.

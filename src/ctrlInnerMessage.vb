@@ -15,7 +15,7 @@ Public Class ctrlInnerMessage
         m_parameter = parameter
         m_ShowCountDown = ShowCountDown
         'aggiungo il messaggio al form
-        m_TypeMsg = -1
+        If Not type = -1 Then m_TypeMsg = -1
         If sMsg IsNot Nothing Then Me.Text = sMsg
         If Not type = -1 Then Me.TypeMessage = type
         m_control.Controls.Add(Me)
@@ -136,8 +136,9 @@ Public Class ctrlInnerMessage
     Dim m_ShowCountDown As Boolean = True
 
     Private Sub ctrlInnerMessage_Resize(sender As Object, e As EventArgs) Handles Me.Resize
-        ' Centres the notice again, but only while it is attached to a parent.
-        If Me.m_control IsNot Nothing Then ShowMsg(m_control)
+        ' Centres the notice again, but only while it is attached to a parent, keeping its
+        ' parameter and countdown display.
+        If Me.m_control IsNot Nothing Then ShowMsg(m_control, parameter:=m_parameter, ShowCountDown:=m_ShowCountDown)
     End Sub
 
     Public Property AlignMsg As System.Drawing.ContentAlignment

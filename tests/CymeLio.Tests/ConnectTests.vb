@@ -78,4 +78,70 @@ Public Class ConnectTests
         Assert.NotEqual(eBck_Result.OK, PollAnsweredWith({0, 0}, 1))
         Assert.NotEqual(eBck_Result.OK, PollAnsweredWith({0, 0, 0}, 0))
     End Sub
+
+    ''' <summary>
+    ''' The type's icon is drawn on the notice's back colour; the designer's blank picture is clear.
+    ''' </summary>
+    <Fact>
+    Public Sub InnerMessageOfAnotherSizeKeepsItsParameterAndIcon()
+        TestEnv.Start()
+        Dim got As Object = Nothing
+        Using host As New Panel With {.Size = New Size(600, 300)}, msg As New ctrlInnerMessage
+            AddHandler msg.onFinishCounter, Sub(s, m, p) got = p
+            msg.ShowMsg(host, New Size(300, 80), "Starting", ctrlInnerMessage.eTypeMessage.InfoIco, 0, "param")
+            Assert.Equal(255, CInt(msg.Icon.ToBitmap().GetPixel(24, 24).A))
+            msg.Close()
+        End Using
+        Assert.Equal("param", got)
+    End Sub
+
+    Private Shared Function IsColor(bmp As Bitmap, x As Integer, y As Integer, c As Color) As Boolean
+        Return bmp.GetPixel(x, y).ToArgb = c.ToArgb
+    End Function
+
+    ''' <summary>
+    ''' A square badge on an 80x40 area is the middle 40x40, where its text goes.
+    ''' </summary>
+    <Fact>
+    Public Sub BadgeShapeIsDrawnWhereItsTextIs()
+        For Each mode As eModeRectangle In {eModeRectangle.Rounded, eModeRectangle.Triangle}
+            Using bmp As New Bitmap(80, 40), g As Graphics = Graphics.FromImage(bmp), f As New Font("Arial", 10)
+                g.SetClip(New Rectangle(0, 0, 80, 40))
+                ModuleIcon.DrawRoundTextIcon(g, "", f, Color.White, Color.Green, Color.Black, mode)
+                Assert.True(IsColor(bmp, 40, 30, Color.Green), mode.ToString)
+                Assert.True(IsColor(bmp, 5, 38, Color.White), mode.ToString)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub IconAlignedTopIsDrawnAtTheTopOfTheBox()
+        Using red As New Bitmap(32, 32), pic As New PictureBox With {.Size = New Size(48, 100)}
+            Graphics.FromImage(red).Clear(Color.Red)
+            ModuleIcon.SetPicturesIcon(pic, Icon.FromHandle(red.GetHicon), New Size(48, 48), eModeTextAlign.Top)
+            Assert.Equal(New Size(48, 100), pic.Image.Size)
+            Assert.True(IsColor(pic.Image, 24, 4, Color.Red))
+            Assert.False(IsColor(pic.Image, 24, 60, Color.Red))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PortraitImageFitsASquareCanvas()
+        Using src As New Bitmap(50, 100)
+            Graphics.FromImage(src).Clear(Color.Red)
+            Using out As Bitmap = ModuleIcon.GetRescaledImage(src, New Size(64, 64), New Size(64, 64), Color.White)
+                Assert.True(IsColor(out, 32, 2, Color.Red))
+                Assert.True(IsColor(out, 4, 32, Color.White))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PictureSetToNothingLeavesNoIcon()
+        Using pic As New PictureBoxText With {.Size = New Size(48, 48)}, bmp As New Bitmap(48, 48)
+            pic.Image = bmp
+            pic.Image = Nothing
+            Assert.Null(pic.Icon)
+        End Using
+    End Sub
 End Class
