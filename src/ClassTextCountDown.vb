@@ -26,7 +26,7 @@ Public Class ClassTextCountDown
 
     Event onStopEvent(sender As Object, message As String, wparam As Object)
     Event onStartEvent(sender As Object, message As String, wparam As Object)
-    Event onTickEvent(sender As Object, message As Object, wparam As Object, cancel As Boolean)
+    Event onTickEvent(sender As Object, message As Object, wparam As Object, ByRef cancel As Boolean)
 
     Sub New(Message As Object, CountDown As Integer, Optional Interval As eTypeInterval = eTypeInterval.Seconds, Optional wparams As Object = Nothing)
         timer.Enabled = False
@@ -106,7 +106,8 @@ Public Class ClassTextCountDown
 
     Public Sub Start()
         timer.Enabled = True
-        RaiseEvent onStartEvent(Me, m_Message, m_wparams)
+        ' Start handlers receive the original text, as stop handlers do.
+        RaiseEvent onStartEvent(Me, m_MessageOriginal, m_wparams)
 
     End Sub
 

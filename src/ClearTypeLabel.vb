@@ -14,6 +14,7 @@ Public Class ClearTypeLabel 'will show colored font smoothing on a colored backg
         Set(ByVal value As TextRenderingHint)
             If value <> _hint Then
                 _hint = value
+                Invalidate()
             End If
         End Set
     End Property

@@ -13,10 +13,10 @@ Public Class DialogCombo
     Public Sub New(ByVal Title As String, ByVal Choises As List(Of String), ByVal Values As List(Of Object), Optional ByVal Caption As String = "Select Choise")
         Dim Lista As New List(Of DictionaryEntry)
 
-        For Each Scelta As String In Choises
-            ' IndexOf finds the first match, so a repeated label takes the value of its first
-            ' occurrence. Values needs at least as many items as Choises.
-            Lista.Add(New DictionaryEntry(Scelta, Values(Choises.IndexOf(Scelta))))
+        For i As Integer = 0 To Choises.Count - 1
+            ' Each label takes the value at its own index, also a repeated one. Values needs at
+            ' least as many items as Choises.
+            Lista.Add(New DictionaryEntry(Choises(i), Values(i)))
         Next
 
         init(Title, Lista, Caption)

@@ -188,13 +188,14 @@ Partial Class NumericTextBox
 
     ''' <summary>
     ''' Switching converts the current text: "255" becomes "FF", "FF" becomes 255, and empty becomes
-    ''' 0. If conversion fails, the text is left as it was.
+    ''' 0. If conversion fails, the text is left as it was. Setting the mode it has changes nothing.
     ''' </summary>
     Public Property IsHexadecimal() As Boolean
         Get
             Return IsHex
         End Get
         Set(ByVal Value As Boolean)
+            If Value = IsHex Then Exit Property
             IsHex = Value
             HexOK = Value
             Try

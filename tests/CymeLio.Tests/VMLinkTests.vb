@@ -78,4 +78,16 @@ Public Class VMLinkTests
         MC.Signal(mac, 0)
         Assert.Equal(Of Byte)(0, Search().blink_on)
     End Sub
+
+    <Fact>
+    Public Sub CPortStaysDecimalWhenSetDecimalAgain()
+        Using t As New NumericTextBox With {.Text = "10"}
+            t.IsHexadecimal = False
+            Assert.Equal("10", t.Text)
+            t.IsHexadecimal = True
+            Assert.Equal("A", t.Text)
+            t.IsHexadecimal = False
+            Assert.Equal("10", t.Text)
+        End Using
+    End Sub
 End Class
