@@ -145,9 +145,22 @@ Public Class UpdateTests
         TestEnv.Connected()
         InitScadaSoap()
         Dim b As Byte() = File.ReadAllBytes(Path.Combine(PkgDir, "bn_main.bsupd"))
-        Assert.True(ScadaObject.UploadFile(b))
-        ' Cancelled as soon as it has started, as the updater's F2 cancels it.
-        Assert.False(ScadaObject.UploadFile(b, Sub(p) ScadaObject.CancelLastPendingMethod()))
+        ' The next goes to a service that takes it and never answers, and is cancelled as soon as it has
+        ' started, as the updater's F2 cancels it. On a pool thread: the cancelled upload's operation
+        ' would otherwise hold xunit's synchronization context, and move the next tests to another thread.
+        Dim silent As New TcpListener(IPAddress.Loopback, 0)
+        silent.Start()
+        Dim url As String = ScadaObject.Url
+        Try
+            Threading.Tasks.Task.Run(Sub()
+                                         Assert.True(ScadaObject.UploadFile(b))
+                                         ScadaObject.Url = String.Format("http://127.0.0.1:{0}/", CType(silent.LocalEndpoint, IPEndPoint).Port)
+                                         Assert.False(ScadaObject.UploadFile(b, Sub(p) ScadaObject.CancelLastPendingMethod()))
+                                     End Sub).Wait()
+        Finally
+            ScadaObject.Url = url
+            silent.Stop()
+        End Try
     End Sub
 
     <Fact>
