@@ -20,7 +20,8 @@ Friend Class DiskUtils
                     ' OK holds when the file system name starts with "FAT", e.g. FAT32; an unformatted
                     ' partition has none and is listed with an empty type. Add throws on a repeated
                     ' drive letter.
-                    RetVal.Add(name, New cUSBKey With {.Label = label, .OK = If(queryDrive("FileSystem"), "").ToString.StartsWith("FAT"), .Type = If(queryDrive("FileSystem"), "").ToString})
+                    Dim fileSystem As String = If(queryDrive("FileSystem"), "").ToString
+                    RetVal.Add(name, New cUSBKey With {.Label = label, .OK = fileSystem.StartsWith("FAT"), .Type = fileSystem})
                 Next
             Next
         Next

@@ -15,9 +15,12 @@ Public Class ctrlInnerMessage
         m_parameter = parameter
         m_ShowCountDown = ShowCountDown
         'aggiungo il messaggio al form
-        If Not type = -1 Then m_TypeMsg = -1
         If sMsg IsNot Nothing Then Me.Text = sMsg
-        If Not type = -1 Then Me.TypeMessage = type
+        If Not type = -1 Then
+            ' Cleared first, so the type's icon is drawn again even when the type is the same.
+            m_TypeMsg = -1
+            Me.TypeMessage = type
+        End If
         m_control.Controls.Add(Me)
         Me.Size = sizeMsg
         ' Half the leftover space, rounded to Integer: a parent 400 wide and a notice 395 wide
