@@ -125,10 +125,7 @@ Public Class StartTests
         g_cTT.BackColor = Color.White
         Try
             g_cTT.Show("x", frm.cmdF10)
-            Dim t As DateTime = DateTime.Now.AddSeconds(5)
-            Do Until drawn OrElse DateTime.Now > t
-                Application.DoEvents()
-            Loop
+            WaitUntil(Function() drawn, 5000)
             Assert.True(drawn)
             Assert.Equal(Color.Red, g_cTT.TitleColor)
             Assert.Equal(Color.White, g_cTT.BackColor)

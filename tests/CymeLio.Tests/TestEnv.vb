@@ -60,6 +60,17 @@ Public Module TestEnv
         Return frm
     End Function
 
+    ''' <summary>
+    ''' Pumps the messages until the condition holds or the milliseconds have passed.
+    ''' </summary>
+    Public Sub WaitUntil(cond As Func(Of Boolean), ms As Integer)
+        Dim limit As Date = Now.AddMilliseconds(ms)
+        Do Until cond() OrElse Now > limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
     Public Function MainForm() As frmMain
         Start()
         Dim frm As frmMain = CymeLio.My.MyProject.Forms.frmMain

@@ -50,14 +50,6 @@ Public Class UpdateTests
         End Using
     End Function
 
-    Private Shared Sub WaitUntil(cond As Func(Of Boolean), ms As Integer)
-        Dim limit As Date = Now.AddMilliseconds(ms)
-        Do Until cond() OrElse Now > limit
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     <Fact>
     Public Sub InteractiveTimerTicksOnTheThreadThatMadeIt()
         Dim tickThread As Integer = -1
