@@ -61,12 +61,12 @@ Public Class CToolTip
     End Structure
 
     Private ToolTipControls As New List(Of ToolTipControl)
-    Private __s As String
+    Private m_sMsgLine As String
     ''' <summary>
     ''' Holds the entry found by the last OnPopup or ComputeTooltipArea. OnDraw paints from it, so
     ''' it relies on Popup having run for the same control just before Draw.
     ''' </summary>
-    Private __c As ToolTipControl
+    Private m_oCurrent As ToolTipControl
 
     ''' <summary>
     ''' This has the same signature as ToolTip.SetToolTip, which it hides. Calls through a
@@ -131,90 +131,90 @@ Public Class CToolTip
     ''' </summary>
     Private Function ComputeTooltipArea(ByVal iIdx As Integer) As String
 
-        Dim fFnt_Tit_W As Single, fFnt_Tit_H As Single
+        Dim fArea_W As Single, fArea_H As Single
         Dim fFnt_Sys_W As Single
-        Dim C As String = "M", iW_Img As Single
+        Dim sPlaceholder As String = "M", iW_Img As Single
 
         Try
 
-            __c = ToolTipControls(iIdx)
+            m_oCurrent = ToolTipControls(iIdx)
             ' Calcola lo spazio necessario per le due scritte
 
             Dim bmp As New Bitmap(200, 100)
             ' Scratch surface for measuring only; its size does not limit the result.
             Dim g As Graphics = Graphics.FromImage(bmp)
 
-            Dim sizeT As SizeF = g.MeasureString(__c.Tit, m_cFnt_Tit)
-            Dim sizeM As SizeF = g.MeasureString(__c.Msg, m_cFnt_Msg)
-            Dim sizeK As SizeF = g.MeasureString(__c.Key, m_cFnt_Key)
+            Dim sizeT As SizeF = g.MeasureString(m_oCurrent.Tit, m_cFnt_Tit)
+            Dim sizeM As SizeF = g.MeasureString(m_oCurrent.Msg, m_cFnt_Msg)
+            Dim sizeK As SizeF = g.MeasureString(m_oCurrent.Key, m_cFnt_Key)
 
             ' The message shares the key line after " - ". So the content is as wide as the title
             ' or as key + separator + message, whichever is wider, and as tall as title + 4 + key
             ' line.
-            fFnt_Tit_W = Math.Max(sizeT.Width, sizeM.Width + sizeK.Width + g.MeasureString(" - ", m_cFnt_Msg).Width)
-            fFnt_Tit_H = sizeT.Height + 4 + sizeK.Height
+            fArea_W = Math.Max(sizeT.Width, sizeM.Width + sizeK.Width + g.MeasureString(" - ", m_cFnt_Msg).Width)
+            fArea_H = sizeT.Height + 4 + sizeK.Height
 
             ' Se è stata impostata un'immagine allora lo spazio dedicato al testo deve tenerne conto
             iW_Img = 0
-            If (Not __c.Img Is Nothing) Then
+            If (Not m_oCurrent.Img Is Nothing) Then
                 ' For example, content 120 × 36 with a 16 × 16 image gives 120 + 16 + 4 = 140 wide
                 ' and max(36, 16) = 36 high; the margins below make rTot 148 × 44.
-                fFnt_Tit_W += __c.Img.Width + 4 ' Lo spazio dall'immagine è fisso = 4
-                fFnt_Tit_H = Math.Max(fFnt_Tit_H, __c.Img.Height)
-                iW_Img = __c.Img.Width
+                fArea_W += m_oCurrent.Img.Width + 4 ' Lo spazio dall'immagine è fisso = 4
+                fArea_H = Math.Max(fArea_H, m_oCurrent.Img.Height)
+                iW_Img = m_oCurrent.Img.Width
             End If
 
             ' Ora che si conosce lo spazio occupato dal contenuto del tooltip, lo alloca
-            fFnt_Tit_W = fFnt_Tit_W + 8  ' alloca 8 punti di margine
-            fFnt_Tit_H = fFnt_Tit_H + 8  ' alloca 8 punti di margine
-            __c.Loc.rTot = New Size(CInt(fFnt_Tit_W), CInt(fFnt_Tit_H))
+            fArea_W = fArea_W + 8  ' alloca 8 punti di margine
+            fArea_H = fArea_H + 8  ' alloca 8 punti di margine
+            m_oCurrent.Loc.rTot = New Size(CInt(fArea_W), CInt(fArea_H))
 
             ' Calcola le coordinate di stampa
-            __c.Loc.Img = Nothing
+            m_oCurrent.Loc.Img = Nothing
             ' Immagine
-            If Not __c.Img Is Nothing Then
-                __c.Loc.Img.X = 4
+            If Not m_oCurrent.Img Is Nothing Then
+                m_oCurrent.Loc.Img.X = 4
                 ' Centers the image vertically: (44 − 16) / 2 = 14 in that example.
-                __c.Loc.Img.Y = (__c.Loc.rTot.Height - __c.Img.Height) / 2
+                m_oCurrent.Loc.Img.Y = (m_oCurrent.Loc.rTot.Height - m_oCurrent.Img.Height) / 2
             Else
-                __c.Loc.Img.X = 0
-                __c.Loc.Img.Y = 0
+                m_oCurrent.Loc.Img.X = 0
+                m_oCurrent.Loc.Img.Y = 0
             End If
 
             ' Titolo
-            __c.Loc.Tit = Nothing
+            m_oCurrent.Loc.Tit = Nothing
             ' Without a title, Tit.Y is set so that the key line, sizeT.Height + 4 below it, lands
             ' near the middle.
-            If __c.Tit = "" Then
-                __c.Loc.Tit.X = 0
-                __c.Loc.Tit.Y = (__c.Loc.rTot.Height - sizeK.Height) / 2 - 4
+            If m_oCurrent.Tit = "" Then
+                m_oCurrent.Loc.Tit.X = 0
+                m_oCurrent.Loc.Tit.Y = (m_oCurrent.Loc.rTot.Height - sizeK.Height) / 2 - 4
             Else
                 ' The title starts 4 to the right of the image, or at 4 when there is none.
-                __c.Loc.Tit.X = __c.Loc.Img.X + iW_Img + 4
-                __c.Loc.Tit.Y = 4 ' fisso
+                m_oCurrent.Loc.Tit.X = m_oCurrent.Loc.Img.X + iW_Img + 4
+                m_oCurrent.Loc.Tit.Y = 4 ' fisso
             End If
 
             ' Key
-            __c.Loc.Key = Nothing
-            __c.Loc.Key.X = __c.Loc.Img.X + iW_Img + 4
+            m_oCurrent.Loc.Key = Nothing
+            m_oCurrent.Loc.Key.X = m_oCurrent.Loc.Img.X + iW_Img + 4
             ' Key and message share one row below the title.
-            __c.Loc.Key.Y = __c.Loc.Tit.Y + sizeT.Height + 4
+            m_oCurrent.Loc.Key.Y = m_oCurrent.Loc.Tit.Y + sizeT.Height + 4
 
             ' Descrizione
-            __c.Loc.Msg = Nothing
-            __c.Loc.Msg.X = __c.Loc.Key.X + sizeK.Width - 6
-            __c.Loc.Msg.Y = __c.Loc.Tit.Y + sizeT.Height + 4
+            m_oCurrent.Loc.Msg = Nothing
+            m_oCurrent.Loc.Msg.X = m_oCurrent.Loc.Key.X + sizeK.Width - 6
+            m_oCurrent.Loc.Msg.Y = m_oCurrent.Loc.Tit.Y + sizeT.Height + 4
 
             ' Writes the updated copy back.
-            ToolTipControls(iIdx) = __c
-            C = "0"
+            ToolTipControls(iIdx) = m_oCurrent
+            sPlaceholder = "0"
             ' The base shows nothing for empty text, so a run of "0"s at least as wide as the
             ' content in m_cFnt_Sys is registered. With 148 wide at 8 per "0", that gives 19
             ' zeros.
             Do
-                fFnt_Sys_W = CSng(g.MeasureString(C, m_cFnt_Sys).Width)
-                If fFnt_Sys_W < fFnt_Tit_W Then
-                    C += "0"
+                fFnt_Sys_W = CSng(g.MeasureString(sPlaceholder, m_cFnt_Sys).Width)
+                If fFnt_Sys_W < fArea_W Then
+                    sPlaceholder += "0"
                 Else
                     Exit Do
                 End If
@@ -222,15 +222,15 @@ Public Class CToolTip
             g.Dispose()
             bmp.Dispose()
             ' Base call; this registers the control with the underlying ToolTip.
-            MyBase.SetToolTip(__c.Ctl, C)
-            Debug.Print("Tooltip set: " & __c.Ctl.Name & " " & C)
+            MyBase.SetToolTip(m_oCurrent.Ctl, sPlaceholder)
+            Debug.Print("Tooltip set: " & m_oCurrent.Ctl.Name & " " & sPlaceholder)
 
         Catch ex As Exception
             DebugAssert(ex)
         End Try
 
         ' After an early failure this is still "M".
-        Return C
+        Return sPlaceholder
 
     End Function
 
@@ -509,7 +509,7 @@ Public Class CToolTip
         Try
             For Each oItem In ToolTipControls
                 If oItem.Ctl Is e.AssociatedControl Then
-                    __c = oItem ' Rende testo e colori disponibili anche all'esterno
+                    m_oCurrent = oItem ' Rende testo e colori disponibili anche all'esterno
                     bFound = True
                     Exit For
                 End If
@@ -522,7 +522,7 @@ Public Class CToolTip
             If AutoSize = False Then
                 e.ToolTipSize = Size
             Else
-                e.ToolTipSize = __c.Loc.rTot
+                e.ToolTipSize = m_oCurrent.Loc.rTot
             End If
         Catch ex As Exception
             DebugAssert(ex)
@@ -547,7 +547,7 @@ Public Class CToolTip
             If Not m_cBGI Is Nothing Then
                 ' Stretched to the entry's computed size, not to e.Bounds.
                 Dim BGClone As Bitmap = CType(m_cBGI.Clone, Bitmap)
-                Dim BGResized As Bitmap = ResizeBitmap(BGClone, __c.Loc.rTot.Width, __c.Loc.rTot.Height)
+                Dim BGResized As Bitmap = ResizeBitmap(BGClone, m_oCurrent.Loc.rTot.Width, m_oCurrent.Loc.rTot.Height)
                 g.DrawImage(BGResized, 0, 0)
                 BGResized.Dispose()
                 BGClone.Dispose()
@@ -556,17 +556,17 @@ Public Class CToolTip
             ' Drawn after the background image so the border stays visible.
             e.DrawBorder() 'draws the border of the tooltip
             ' Immagine customizzata (se presente)
-            If Not __c.Img Is Nothing Then
-                g.DrawImageUnscaled(__c.Img, __c.Loc.Img.X, __c.Loc.Img.Y)
+            If Not m_oCurrent.Img Is Nothing Then
+                g.DrawImageUnscaled(m_oCurrent.Img, m_oCurrent.Loc.Img.X, m_oCurrent.Loc.Img.Y)
             End If
 
             Using bTit As New SolidBrush(m_iClr_Tit), bKey As New SolidBrush(m_iClr_Key), bMsg As New SolidBrush(m_iClr_Msg)
                 ' Trim(vbLf) removes only leading and trailing line feeds.
-                g.DrawString(__c.Tit.Trim(vbLf), m_cFnt_Tit, bTit, __c.Loc.Tit.X, __c.Loc.Tit.Y)
-                g.DrawString(__c.Key.Trim(vbLf), m_cFnt_Key, bKey, __c.Loc.Key.X, __c.Loc.Key.Y)
+                g.DrawString(m_oCurrent.Tit.Trim(vbLf), m_cFnt_Tit, bTit, m_oCurrent.Loc.Tit.X, m_oCurrent.Loc.Tit.Y)
+                g.DrawString(m_oCurrent.Key.Trim(vbLf), m_cFnt_Key, bKey, m_oCurrent.Loc.Key.X, m_oCurrent.Loc.Key.Y)
                 ' The separator appears only with a key, though the layout width always reserves it.
-                If __c.Key <> "" Then __s = " - " & __c.Msg Else __s = __c.Msg
-                g.DrawString(__s.Trim(vbLf), m_cFnt_Msg, bMsg, __c.Loc.Msg.X, __c.Loc.Msg.Y)
+                If m_oCurrent.Key <> "" Then m_sMsgLine = " - " & m_oCurrent.Msg Else m_sMsgLine = m_oCurrent.Msg
+                g.DrawString(m_sMsgLine.Trim(vbLf), m_cFnt_Msg, bMsg, m_oCurrent.Loc.Msg.X, m_oCurrent.Loc.Msg.Y)
             End Using
 
         Catch ex As Exception
