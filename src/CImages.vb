@@ -63,10 +63,10 @@ Public Class CImage
     Public Function Rescaled(ByVal Size As Size, ByVal bgColor As Color) As Image
         ' This format has no alpha channel, so the result is opaque whatever alpha bgColor has.
         Dim bmp As Bitmap = New Global.System.Drawing.Bitmap(Size.Width, Size.Height, Imaging.PixelFormat.Format32bppRgb)
-        Dim aspect As Single = Size.Width / Image.Width
+        Dim scale As Single = Size.Width / Image.Width
         ' Single to Integer rounds to the nearest integer, with halves going to even.
-        Dim iW As Integer = Image.Width * aspect
-        Dim iH As Integer = Image.Height * aspect
+        Dim iW As Integer = Image.Width * scale
+        Dim iH As Integer = Image.Height * scale
         Dim Immg As Image = Rescale(iW, iH)
         Dim locP As New PointF(((bmp.Width - Immg.Width) / 2), ((bmp.Height - Immg.Height) / 2))
         Using g As Graphics = Global.System.Drawing.Graphics.FromImage(bmp)

@@ -36,10 +36,10 @@ Public Class ClassTextCountDown
         m_Message = Message
         ' The text is captured once. Each tick builds on this value, so the number is not appended
         ' twice.
-        m_MessageOriginal = ObjectText("Text")
+        m_MessageOriginal = ObjectProperty("Text")
 
     End Sub
-    Private Property ObjectText(NameProperty As String) As Object
+    Private Property ObjectProperty(NameProperty As String) As Object
         Get
             ' GetProperty returns Nothing for a missing property, so an object without that
             ' property throws here.
@@ -119,11 +119,11 @@ Public Class ClassTextCountDown
 
     Public Property Color As Color
         Get
-            Return ObjectText("ForeColor")
+            Return ObjectProperty("ForeColor")
         End Get
 
         Set(ByVal value As Color)
-            ObjectText("ForeColor") = value
+            ObjectProperty("ForeColor") = value
         End Set
     End Property
 
@@ -133,7 +133,7 @@ Public Class ClassTextCountDown
         End Get
         Set(value As String)
             m_MessageOriginal = value
-            ObjectText("Text") = m_MessageOriginal
+            ObjectProperty("Text") = m_MessageOriginal
         End Set
     End Property
 
@@ -160,7 +160,7 @@ Public Class ClassTextCountDown
         If Not cancel Then
             Try
                 ' Example: "Wait", count 5, " .. ", Seconds gives "Wait .. 5sec."
-                ObjectText("Text") = String.Format("{0}{2}{1}{3}", m_MessageOriginal, m_CountDown, m_separator, msgTime)
+                ObjectProperty("Text") = String.Format("{0}{2}{1}{3}", m_MessageOriginal, m_CountDown, m_separator, msgTime)
             Catch ex As Exception
                 Debug.Print("TextCountDown: Oggetto non supportato!!!")
             End Try
