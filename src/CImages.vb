@@ -127,8 +127,7 @@ Public Class CImages
     Public IMG As New Collection
     Public Sub AddImage(ByRef eType As eHMI_ImgType, ByRef sID As String, ByRef sMsg As String, ByRef eMode As eHMI_ImgMode, ByRef eID As eHMI_Img, ByRef cImg As Image, Optional ByRef iW As UInteger = 0, Optional ByRef iH As UInteger = 0)
         Try
-            Dim sTxt As String = sMsg
-            Dim TmpImg As New CImage(sID, sTxt, eType, eMode)
+            Dim TmpImg As New CImage(sID, sMsg, eType, eMode)
             Select Case eType
                 Case eHMI_ImgType.eNat
                     ' Stores a copy, so the caller keeps ownership of cImg.

@@ -300,8 +300,7 @@ Module ModuleIcon
 
         ' The returned Icon owns its own handle; the bitmap and the handle GetHicon made are released.
         Using bmp As Bitmap = NewColorImage(Col, Size, ForeColor, Text, Font)
-            Dim NewColIcon As Icon = IconFromBitmap(bmp)
-            Return NewColIcon
+            Return IconFromBitmap(bmp)
         End Using
     End Function
 

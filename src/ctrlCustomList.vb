@@ -144,19 +144,15 @@ Public Class ctrlCustomListCheck
     End Sub
 
 Private Sub ctrlCustomList_Resize(sender As Object, e As EventArgs) Handles Me.Resize
-    Dim m_bmp, outputBmp As System.Drawing.Bitmap
-
     ' The rendered copy it replaces is disposed; BackgroundAlpha may have handed the base the source.
     Dim oldBmp As Image = MyBase.BackgroundImage
     ' If resize of image is needed...
     If m_BackgroundImageResize And Size.Width > 0 And Size.Height > 0 Then
         ' Stretches to the control's size. A zero width or height, such as when minimized or not
         ' yet laid out, falls through to the source size instead.
-        outputBmp = GetRescaledImage(m_BackgroundImage, Size, m_BackgroundImage.Size, MyBase.BackColor, True, m_BackgroundAlpha)
-        MyBase.BackgroundImage = outputBmp
+        MyBase.BackgroundImage = GetRescaledImage(m_BackgroundImage, Size, m_BackgroundImage.Size, MyBase.BackColor, True, m_BackgroundAlpha)
     Else
-        m_bmp = GetRescaledImage(m_BackgroundImage, m_BackgroundImage.Size, m_BackgroundImage.Size, MyBase.BackColor, True, m_BackgroundAlpha)
-        MyBase.BackgroundImage = m_bmp
+        MyBase.BackgroundImage = GetRescaledImage(m_BackgroundImage, m_BackgroundImage.Size, m_BackgroundImage.Size, MyBase.BackColor, True, m_BackgroundAlpha)
     End If
     If oldBmp IsNot Nothing AndAlso oldBmp IsNot m_BackgroundImage Then oldBmp.Dispose()
 End Sub
@@ -339,16 +335,13 @@ Public Class ctrlCustomList
     End Sub
 
 Private Sub ctrlCustomList_Resize(sender As Object, e As EventArgs) Handles Me.Resize
-    Dim m_bmp, outputBmp As System.Drawing.Bitmap
     ' The rendered copy it replaces is disposed.
     Dim oldBmp As Image = MyBase.BackgroundImage
     ' If resize of image is needed...
     If m_BackgroundImageResize And Size.Width > 0 And Size.Height > 0 Then
-        outputBmp = GetRescaledImage(m_BackgroundImage, Size, m_BackgroundImage.Size, BackColor, True, m_BackgroundAlpha)
-        MyBase.BackgroundImage = outputBmp
+        MyBase.BackgroundImage = GetRescaledImage(m_BackgroundImage, Size, m_BackgroundImage.Size, BackColor, True, m_BackgroundAlpha)
     Else
-        m_bmp = GetRescaledImage(m_BackgroundImage, m_BackgroundImage.Size, m_BackgroundImage.Size, BackColor, True, m_BackgroundAlpha)
-        MyBase.BackgroundImage = m_bmp
+        MyBase.BackgroundImage = GetRescaledImage(m_BackgroundImage, m_BackgroundImage.Size, m_BackgroundImage.Size, BackColor, True, m_BackgroundAlpha)
     End If
     If oldBmp IsNot Nothing Then oldBmp.Dispose()
 End Sub
