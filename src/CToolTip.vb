@@ -212,7 +212,7 @@ Public Class CToolTip
             ' content in m_cFnt_Sys is registered. With 148 wide at 8 per "0", that gives 19
             ' zeros.
             Do
-                fFnt_Sys_W = CSng(g.MeasureString(sPlaceholder, m_cFnt_Sys).Width)
+                fFnt_Sys_W = g.MeasureString(sPlaceholder, m_cFnt_Sys).Width
                 If fFnt_Sys_W < fArea_W Then
                     sPlaceholder += "0"
                 Else
