@@ -9,7 +9,7 @@ Public Class ARP
     Private Const ERROR_INSUFFICIENT_BUFFER As Integer = 122
 
     <DllImport("Iphlpapi", SetLastError:=True, CharSet:=CharSet.Ansi)>
-    Shared Function GetIpNetTable(ByVal pTcpTable As IntPtr, ByRef pdwSize As Integer, ByVal bOrder As Boolean) As Integer
+    Shared Function GetIpNetTable(ByVal pIpNetTable As IntPtr, ByRef pdwSize As Integer, ByVal bOrder As Boolean) As Integer
     End Function
     <DllImport("Iphlpapi", SetLastError:=True, CharSet:=CharSet.Ansi)>
     Shared Function FlushIpNetTable(ByVal dwIfIndex As Integer) As Integer
@@ -39,20 +39,20 @@ Public Class ARP
         Dim dwSize, retVal As Integer
         Dim index As Integer
         Dim nInterfaces As Integer
-        Dim y As IntPtr = IntPtr.Zero
+        Dim pTable As IntPtr = IntPtr.Zero
         Dim col As New List(Of Arp)
         ' This first call passes a null buffer and only reports the needed size in dwSize. The
         ' second call fills the buffer; if that call fails, the list comes back empty.
         retVal = GetIpNetTable(IntPtr.Zero, dwSize, 0)
-        Dim nStructSize As Integer
-        y = Marshal.AllocCoTaskMem(dwSize)
-        retVal = GetIpNetTable(y, dwSize, 0)
+        Dim nRows As Integer
+        pTable = Marshal.AllocCoTaskMem(dwSize)
+        retVal = GetIpNetTable(pTable, dwSize, 0)
         If (retVal = 0) Then
             ' The table starts with a 32-bit row count, and the rows follow it, so rowPtr skips 4
             ' bytes.
-            nStructSize = Marshal.ReadInt32(y)
-            Dim rowPtr As IntPtr = New IntPtr(y.ToInt64 + Marshal.SizeOf(GetType(UInt32)))
-            For index = 0 To nStructSize - 1
+            nRows = Marshal.ReadInt32(pTable)
+            Dim rowPtr As IntPtr = New IntPtr(pTable.ToInt64 + Marshal.SizeOf(GetType(UInt32)))
+            For index = 0 To nRows - 1
                 Dim poRow As MIB_IPNETROW = DirectCast(Marshal.PtrToStructure(New IntPtr(rowPtr.ToInt64 + (index * Marshal.SizeOf(GetType(MIB_IPNETROW)))), GetType(MIB_IPNETROW)), MIB_IPNETROW)
                 ' A row that fails to convert is skipped silently, and the other rows are still
                 ' listed.
@@ -71,7 +71,7 @@ Public Class ARP
             Next
         End If
         'Finally, free the allocated memory
-        Marshal.FreeCoTaskMem(y)
+        Marshal.FreeCoTaskMem(pTable)
         GetNumberOfInterfaces(nInterfaces)
         If (nInterfaces > 0) Then
             For index = 0 To nInterfaces - 1
