@@ -134,7 +134,7 @@ Friend Class MulticastSample
         For i = 0 To m_IP_JoinGroup.Length - 1
             mcastEndpoint_List(i) = Nothing
             mcastEndpoint_List(i) = New MulticastEndpoint
-            iSize = &H101 '257
+            iSize = MULTICAST_RECIVE_LEN
 
             'Listener
             mcastEndpoint_List(i).bindAddress = Net.IPAddress.Parse(m_IP_Bind(i))
@@ -157,7 +157,7 @@ Friend Class MulticastSample
 
         ReDim mcastEndpoint_Send(m_IP_JoinGroup.Length - 1)
         For i = 0 To m_IP_JoinGroup.Length - 1
-            iSize = &HFA '250
+            iSize = MULTICAST_SEND_LEN
             mcastEndpoint_Send(i) = Nothing
             mcastEndpoint_Send(i) = New MulticastEndpoint
 
@@ -432,7 +432,7 @@ Friend Class MulticastSample
                         index = index + 1
 
                         'Ethernet
-                        mcastEndpoint_Send(i).dataBuffer(index) = 0
+                        mcastEndpoint_Send(i).dataBuffer(index) = MULTICAST_APPLY_ETH0
                         index = index + 1
 
                         'Mac Address
@@ -532,7 +532,7 @@ Friend Class MulticastSample
                         index = index + 1
 
                         'Ethernet
-                        mcastEndpoint_Send(i).dataBuffer(index) = 0
+                        mcastEndpoint_Send(i).dataBuffer(index) = MULTICAST_APPLY_ETH0
                         index = index + 1
 
                         'Mac Address
