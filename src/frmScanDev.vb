@@ -49,18 +49,16 @@ Public Class frmScanDev
         ' Add any initialization after the InitializeComponent() call.
         Try
             With lstDev
-                ' Literal indices 0 to 9 must stay equal to the matching COL_ constants, since
-                ' cells are placed by those constants.
-                .Columns.Insert(0, "Device Name", 95, HorizontalAlignment.Left)
-                .Columns.Insert(1, "HW type", 50, HorizontalAlignment.Left)
-                .Columns.Insert(2, "Primary Eth", 75, HorizontalAlignment.Left)
-                .Columns.Insert(3, "Eth1: MAC Address", 120, HorizontalAlignment.Left)
-                .Columns.Insert(4, "Eth1: IP Address", 95, HorizontalAlignment.Left)
-                .Columns.Insert(5, "Eth1: Netmask", 90, HorizontalAlignment.Left)
-                .Columns.Insert(6, "Eth1: Gateway", 90, HorizontalAlignment.Left)
-                .Columns.Insert(7, "Eth1: IP Mode", 85, HorizontalAlignment.Left)
-                .Columns.Insert(8, "Eth2: MAC Address", 120, HorizontalAlignment.Left)
-                .Columns.Insert(9, "Eth2: IP Address", 95, HorizontalAlignment.Left)
+                .Columns.Insert(COL_DVCNAME, "Device Name", 95, HorizontalAlignment.Left)
+                .Columns.Insert(COL_HW_TYPE, "HW type", 50, HorizontalAlignment.Left)
+                .Columns.Insert(COL_PRIETH, "Primary Eth", 75, HorizontalAlignment.Left)
+                .Columns.Insert(COL_MAC_ADD_1, "Eth1: MAC Address", 120, HorizontalAlignment.Left)
+                .Columns.Insert(COL_IP_ADDR_1, "Eth1: IP Address", 95, HorizontalAlignment.Left)
+                .Columns.Insert(COL_NET_1, "Eth1: Netmask", 90, HorizontalAlignment.Left)
+                .Columns.Insert(COL_GATE_1, "Eth1: Gateway", 90, HorizontalAlignment.Left)
+                .Columns.Insert(COL_IP_MODE_1, "Eth1: IP Mode", 85, HorizontalAlignment.Left)
+                .Columns.Insert(COL_MAC_ADD_2, "Eth2: MAC Address", 120, HorizontalAlignment.Left)
+                .Columns.Insert(COL_IP_ADDR_2, "Eth2: IP Address", 95, HorizontalAlignment.Left)
                 .Columns.Insert(COL_NET_2, "Eth2: Netmask", 90, HorizontalAlignment.Left)
                 .Columns.Insert(COL_GATE_2, "Eth2: Gateway", 90, HorizontalAlignment.Left)
                 .Columns.Insert(COL_IP_MODE_2, "Eth2: IP Mode", 85, HorizontalAlignment.Left)
