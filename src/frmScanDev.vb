@@ -27,7 +27,7 @@ Public Class frmScanDev
     Private Const COL_CPORT As Integer = 14
     Private Const COL_BAUDRATE As Integer = 15
     Private Const COL_REMOTE As Integer = 16
-    Private Const LENGHT_COL As Integer = 16
+    Private Const COL_LAST As Integer = 16
 
     Private Const MULTICAST_GROUP_ETH0 As String = "224.0.0.20"
     Private Const MULTICAST_GROUP_ETH1 As String = "224.0.0.21"
@@ -113,14 +113,14 @@ Public Class frmScanDev
         'Inizializzazione Multicast Eth1
         If m_bCreated = False Then
 
-            Dim a_CAG(1) As String
-            a_CAG(0) = cIni.GetString("VMLink", "Group1", MULTICAST_GROUP_ETH0)
-            a_CAG(1) = cIni.GetString("VMLink", "Group2", MULTICAST_GROUP_ETH1)
+            Dim aGroups(1) As String
+            aGroups(0) = cIni.GetString("VMLink", "Group1", MULTICAST_GROUP_ETH0)
+            aGroups(1) = cIni.GetString("VMLink", "Group2", MULTICAST_GROUP_ETH1)
 
             'di Ascolto
             MC.IP_Bind = m_IP
             MC.IP_JoinGroup = m_IP
-            MC.MulticastGroup = a_CAG
+            MC.MulticastGroup = aGroups
             MC.Port = "33334"
             MC.Size = "257"
             MC.CreateListener()
@@ -128,7 +128,7 @@ Public Class frmScanDev
             'di Invio
             MC.IP_Bind = m_IP
             MC.IP_JoinGroup = m_IP
-            MC.MulticastGroup = a_CAG
+            MC.MulticastGroup = aGroups
             MC.Port = "33333"
             MC.Size = "250"
             MC.CreateSender()
@@ -193,9 +193,9 @@ Public Class frmScanDev
             Me.BeginInvoke(New Delegate_ListViewItem_Add(AddressOf AddDevice), Device)
         Else '' must in main thread of controls
 
-            ' LENGHT_COL is the highest column index, not a count, so this array has 17 slots, 0
-            ' to 16, one per column.
-            Dim aItem(LENGHT_COL) As String
+            ' COL_LAST is the highest column index, so this array has 17 slots, 0 to 16, one per
+            ' column.
+            Dim aItem(COL_LAST) As String
 
             'Name
             aItem(COL_DVCNAME) = Device.device_name
