@@ -76,8 +76,7 @@ Public Class frmScanDev
                 .FullRowSelect = True
                 .GridLines = True
 
-                Dim aFont As New Font("Arial", 8)
-                .Font = aFont
+                .Font = New Font("Arial", 8)
 
             End With
 
@@ -268,8 +267,7 @@ Public Class frmScanDev
             End Select
 
             'Insert into the list
-            Dim litem As New ListViewItem(aItem)
-            lstDev.Items.Add(litem)
+            lstDev.Items.Add(New ListViewItem(aItem))
 
             ''Aggiornamento ListView
             Application.DoEvents()
@@ -384,18 +382,14 @@ Public Class frmScanDev
 
     End Sub
     Private Sub SignalToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SignalToolStripMenuItem.Click
-        Dim sMAC As String
         ' The device is addressed by its Eth1 MAC, read from the row; 1 turns signalling on, 0
         ' turns it off.
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 1)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 1)
 
     End Sub
 
     Private Sub SignalOffStripMenu_Click(sender As Object, e As EventArgs) Handles SignalOffStripMenu.Click
-        Dim sMAC As String
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 0)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 0)
 
     End Sub
 
@@ -478,15 +472,11 @@ Public Class frmScanDev
     End Sub
 
     Private Sub cmdF4_Click(sender As Object, e As EventArgs) Handles cmdF4.Click
-        Dim sMAC As String
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 1)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 1)
     End Sub
 
     Private Sub cmdF5_Click(sender As Object, e As EventArgs) Handles cmdF5.Click
-        Dim sMAC As String
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 0)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 0)
 
     End Sub
 
