@@ -36,10 +36,10 @@ Public Class ClassTimerThreading
     Private Sub onTick(sender As Object, e As EventArgs)
         ' Overlapping ticks are dropped rather than queued while a Tick handler is still running;
         ' the flag is taken in one step, so two pool threads cannot both pass.
-        Static SemaphorePage As Integer
-        If m_enabled AndAlso Interlocked.CompareExchange(SemaphorePage, 1, 0) = 0 Then
+        Static TickRunning As Integer
+        If m_enabled AndAlso Interlocked.CompareExchange(TickRunning, 1, 0) = 0 Then
             RaiseEvent Tick(sender, e)
-            SemaphorePage = 0
+            TickRunning = 0
         End If
 
     End Sub
