@@ -6,7 +6,7 @@ Module modGenerale
     ''' included.
     ''' </summary>
     Public TempFolder As String = getFolder(IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "VMService"))
-    Private c As New System.Resources.ResourceManager("CymeLio.Resources", GetType(My.Resources.Resources).Assembly)
+    Private m_ResMan As New System.Resources.ResourceManager("CymeLio.Resources", GetType(My.Resources.Resources).Assembly)
 
 #Region "Event pubblici"
     Public Event onChangeMode(ServiceMode As Boolean, DebugMode As Boolean)
@@ -775,7 +775,7 @@ Module modGenerale
     End Function
 
     Private Sub UI_AddImage(ByRef eType As eHMI_ImgType, ByRef eMode As eHMI_ImgMode, ByRef eID As eHMI_Img, ByRef sImg As String)
-        Dim objImage = CType(c.GetObject(sImg), Image)
+        Dim objImage = CType(m_ResMan.GetObject(sImg), Image)
         With g_Img
             .AddImage(eType, "01", "", eMode, eID, objImage, 0, 0)
         End With
@@ -784,7 +784,7 @@ Module modGenerale
         objImage.Dispose()
     End Sub
     Private Sub UI_AddImage(ByRef eType As eHMI_ImgType, ByRef eMode As eHMI_ImgMode, ByRef sID As String, ByRef sMsg As String, ByRef eID As eHMI_Img, ByRef sImg As String)
-        Dim objImage = CType(c.GetObject(sImg), Image)
+        Dim objImage = CType(m_ResMan.GetObject(sImg), Image)
         With g_Img
             .AddImage(eType, sID, sMsg, eMode, eID, objImage, 0, 0)
         End With
