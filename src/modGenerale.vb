@@ -120,7 +120,7 @@ Module modGenerale
     ''' "120317".
     ''' </summary>
     Private Function DecodeRevision(rev As UInt16) As String
-        Return String.Format("{0:00}{1:00}{2:00}", CType(rev >> 9, UInt16), CType(CType(rev >> 5, UInt16) And &HF, UInt16), CType(rev And BCK_MSK_ALL, UInt16))
+        Return String.Format("{0:00}{1:00}{2:00}", rev >> 9, CType((rev >> 5) And &HF, UInt16), CType(rev And BCK_MSK_ALL, UInt16))
     End Function
     Private Function DecodeHM(hm As UInt16) As String
         Return hm.ToString("X4")
