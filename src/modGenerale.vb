@@ -923,9 +923,9 @@ Module modGenerale
         Dim sBaud As String = cIni.GetString("Settings", "Baud", "115200")
         Dim sIp As String = cIni.GetString("Settings", "TCP/IP", "")
         Dim sTcpPort As String = cIni.GetString("Settings", "Port", "4000")
-        Dim sData As String = cIni.GetString("Settings", "Type", 6)
+        Dim sType As String = cIni.GetString("Settings", "Type", 6)
 
-        g_ConnType = Byte.Parse(sData)
+        g_ConnType = Byte.Parse(sType)
         ' A type not listed here leaves g_ConnMode unchanged.
         Select Case g_ConnType
             Case VMInstruments.ConnType.Local
