@@ -27,7 +27,7 @@ Public Class frmScanDev
     Private Const COL_CPORT As Integer = 14
     Private Const COL_BAUDRATE As Integer = 15
     Private Const COL_REMOTE As Integer = 16
-    Private Const LENGHT_COL As Integer = 16
+    Private Const COL_LAST As Integer = 16
 
     Private Const MULTICAST_GROUP_ETH0 As String = "224.0.0.20"
     Private Const MULTICAST_GROUP_ETH1 As String = "224.0.0.21"
@@ -49,18 +49,16 @@ Public Class frmScanDev
         ' Add any initialization after the InitializeComponent() call.
         Try
             With lstDev
-                ' Literal indices 0 to 9 must stay equal to the matching COL_ constants, since
-                ' cells are placed by those constants.
-                .Columns.Insert(0, "Device Name", 95, HorizontalAlignment.Left)
-                .Columns.Insert(1, "HW type", 50, HorizontalAlignment.Left)
-                .Columns.Insert(2, "Primary Eth", 75, HorizontalAlignment.Left)
-                .Columns.Insert(3, "Eth1: MAC Address", 120, HorizontalAlignment.Left)
-                .Columns.Insert(4, "Eth1: IP Address", 95, HorizontalAlignment.Left)
-                .Columns.Insert(5, "Eth1: Netmask", 90, HorizontalAlignment.Left)
-                .Columns.Insert(6, "Eth1: Gateway", 90, HorizontalAlignment.Left)
-                .Columns.Insert(7, "Eth1: IP Mode", 85, HorizontalAlignment.Left)
-                .Columns.Insert(8, "Eth2: MAC Address", 120, HorizontalAlignment.Left)
-                .Columns.Insert(9, "Eth2: IP Address", 95, HorizontalAlignment.Left)
+                .Columns.Insert(COL_DVCNAME, "Device Name", 95, HorizontalAlignment.Left)
+                .Columns.Insert(COL_HW_TYPE, "HW type", 50, HorizontalAlignment.Left)
+                .Columns.Insert(COL_PRIETH, "Primary Eth", 75, HorizontalAlignment.Left)
+                .Columns.Insert(COL_MAC_ADD_1, "Eth1: MAC Address", 120, HorizontalAlignment.Left)
+                .Columns.Insert(COL_IP_ADDR_1, "Eth1: IP Address", 95, HorizontalAlignment.Left)
+                .Columns.Insert(COL_NET_1, "Eth1: Netmask", 90, HorizontalAlignment.Left)
+                .Columns.Insert(COL_GATE_1, "Eth1: Gateway", 90, HorizontalAlignment.Left)
+                .Columns.Insert(COL_IP_MODE_1, "Eth1: IP Mode", 85, HorizontalAlignment.Left)
+                .Columns.Insert(COL_MAC_ADD_2, "Eth2: MAC Address", 120, HorizontalAlignment.Left)
+                .Columns.Insert(COL_IP_ADDR_2, "Eth2: IP Address", 95, HorizontalAlignment.Left)
                 .Columns.Insert(COL_NET_2, "Eth2: Netmask", 90, HorizontalAlignment.Left)
                 .Columns.Insert(COL_GATE_2, "Eth2: Gateway", 90, HorizontalAlignment.Left)
                 .Columns.Insert(COL_IP_MODE_2, "Eth2: IP Mode", 85, HorizontalAlignment.Left)
@@ -78,8 +76,7 @@ Public Class frmScanDev
                 .FullRowSelect = True
                 .GridLines = True
 
-                Dim aFont As New Font("Arial", 8)
-                .Font = aFont
+                .Font = New Font("Arial", 8)
 
             End With
 
@@ -115,14 +112,14 @@ Public Class frmScanDev
         'Inizializzazione Multicast Eth1
         If m_bCreated = False Then
 
-            Dim a_CAG(1) As String
-            a_CAG(0) = cIni.GetString("VMLink", "Group1", MULTICAST_GROUP_ETH0)
-            a_CAG(1) = cIni.GetString("VMLink", "Group2", MULTICAST_GROUP_ETH1)
+            Dim aGroups(1) As String
+            aGroups(0) = cIni.GetString("VMLink", "Group1", MULTICAST_GROUP_ETH0)
+            aGroups(1) = cIni.GetString("VMLink", "Group2", MULTICAST_GROUP_ETH1)
 
             'di Ascolto
             MC.IP_Bind = m_IP
             MC.IP_JoinGroup = m_IP
-            MC.MulticastGroup = a_CAG
+            MC.MulticastGroup = aGroups
             MC.Port = "33334"
             MC.Size = "257"
             MC.CreateListener()
@@ -130,7 +127,7 @@ Public Class frmScanDev
             'di Invio
             MC.IP_Bind = m_IP
             MC.IP_JoinGroup = m_IP
-            MC.MulticastGroup = a_CAG
+            MC.MulticastGroup = aGroups
             MC.Port = "33333"
             MC.Size = "250"
             MC.CreateSender()
@@ -195,9 +192,9 @@ Public Class frmScanDev
             Me.BeginInvoke(New Delegate_ListViewItem_Add(AddressOf AddDevice), Device)
         Else '' must in main thread of controls
 
-            ' LENGHT_COL is the highest column index, not a count, so this array has 17 slots, 0
-            ' to 16, one per column.
-            Dim aItem(LENGHT_COL) As String
+            ' COL_LAST is the highest column index, so this array has 17 slots, 0 to 16, one per
+            ' column.
+            Dim aItem(COL_LAST) As String
 
             'Name
             aItem(COL_DVCNAME) = Device.device_name
@@ -270,8 +267,7 @@ Public Class frmScanDev
             End Select
 
             'Insert into the list
-            Dim litem As New ListViewItem(aItem)
-            lstDev.Items.Add(litem)
+            lstDev.Items.Add(New ListViewItem(aItem))
 
             ''Aggiornamento ListView
             Application.DoEvents()
@@ -386,18 +382,14 @@ Public Class frmScanDev
 
     End Sub
     Private Sub SignalToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SignalToolStripMenuItem.Click
-        Dim sMAC As String
         ' The device is addressed by its Eth1 MAC, read from the row; 1 turns signalling on, 0
         ' turns it off.
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 1)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 1)
 
     End Sub
 
     Private Sub SignalOffStripMenu_Click(sender As Object, e As EventArgs) Handles SignalOffStripMenu.Click
-        Dim sMAC As String
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 0)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 0)
 
     End Sub
 
@@ -480,15 +472,11 @@ Public Class frmScanDev
     End Sub
 
     Private Sub cmdF4_Click(sender As Object, e As EventArgs) Handles cmdF4.Click
-        Dim sMAC As String
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 1)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 1)
     End Sub
 
     Private Sub cmdF5_Click(sender As Object, e As EventArgs) Handles cmdF5.Click
-        Dim sMAC As String
-        sMAC = lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text
-        MC.Signal(sMAC, 0)
+        MC.Signal(lstDev.Items(m_iSelectedIdx).SubItems(COL_MAC_ADD_1).Text, 0)
 
     End Sub
 

@@ -6,7 +6,7 @@ Module modGenerale
     ''' included.
     ''' </summary>
     Public TempFolder As String = getFolder(IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "VMService"))
-    Private c As New System.Resources.ResourceManager("CymeLio.Resources", GetType(My.Resources.Resources).Assembly)
+    Private m_ResMan As New System.Resources.ResourceManager("CymeLio.Resources", GetType(My.Resources.Resources).Assembly)
 
 #Region "Event pubblici"
     Public Event onChangeMode(ServiceMode As Boolean, DebugMode As Boolean)
@@ -120,7 +120,7 @@ Module modGenerale
     ''' "120317".
     ''' </summary>
     Private Function DecodeRevision(rev As UInt16) As String
-        Return String.Format("{0:00}{1:00}{2:00}", CType(rev >> 9, UInt16), CType(CType(rev >> 5, UInt16) And &HF, UInt16), CType(rev And BCK_MSK_ALL, UInt16))
+        Return String.Format("{0:00}{1:00}{2:00}", rev >> 9, CType((rev >> 5) And &HF, UInt16), CType(rev And BCK_MSK_ALL, UInt16))
     End Function
     Private Function DecodeHM(hm As UInt16) As String
         Return hm.ToString("X4")
@@ -775,7 +775,7 @@ Module modGenerale
     End Function
 
     Private Sub UI_AddImage(ByRef eType As eHMI_ImgType, ByRef eMode As eHMI_ImgMode, ByRef eID As eHMI_Img, ByRef sImg As String)
-        Dim objImage = CType(c.GetObject(sImg), Image)
+        Dim objImage = CType(m_ResMan.GetObject(sImg), Image)
         With g_Img
             .AddImage(eType, "01", "", eMode, eID, objImage, 0, 0)
         End With
@@ -784,7 +784,7 @@ Module modGenerale
         objImage.Dispose()
     End Sub
     Private Sub UI_AddImage(ByRef eType As eHMI_ImgType, ByRef eMode As eHMI_ImgMode, ByRef sID As String, ByRef sMsg As String, ByRef eID As eHMI_Img, ByRef sImg As String)
-        Dim objImage = CType(c.GetObject(sImg), Image)
+        Dim objImage = CType(m_ResMan.GetObject(sImg), Image)
         With g_Img
             .AddImage(eType, sID, sMsg, eMode, eID, objImage, 0, 0)
         End With
@@ -923,9 +923,9 @@ Module modGenerale
         Dim sBaud As String = cIni.GetString("Settings", "Baud", "115200")
         Dim sIp As String = cIni.GetString("Settings", "TCP/IP", "")
         Dim sTcpPort As String = cIni.GetString("Settings", "Port", "4000")
-        Dim sData As String = cIni.GetString("Settings", "Type", 6)
+        Dim sType As String = cIni.GetString("Settings", "Type", 6)
 
-        g_ConnType = Byte.Parse(sData)
+        g_ConnType = Byte.Parse(sType)
         ' A type not listed here leaves g_ConnMode unchanged.
         Select Case g_ConnType
             Case VMInstruments.ConnType.Local
