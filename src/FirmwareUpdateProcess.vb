@@ -95,11 +95,10 @@ Public Class FirmwareUpdateProcess
             If Instrument.RunsScada Then
                 scadaStr = "Z"
             End If
-            ' 15 is the bootloader id and 2 the FPGA id, as in eFirmwareID.
-            If Firmware.FirmwareId = 15 Then
+            If Firmware.FirmwareId = FirmwareIds.Bootloader Then
                 bootLoaderStr = "0."
             End If
-            If Instrument.Sigla = "TD" And Firmware.FirmwareId = 2 Then
+            If Instrument.Sigla = "TD" And Firmware.FirmwareId = FirmwareIds.FPGA Then
                 bootLoaderStr = $"{Firmware.Order}+"
             End If
             If Firmware.Priority Then

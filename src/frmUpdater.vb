@@ -222,11 +222,11 @@ Public Class frmUpdater
                 ' one row.
                 For Each c As VMInstruments.Instrument In cDevsStrums.SelectedStrums.Values
                     Dim bOkType As Boolean
-                    ' IDs 2 and 15 fit any instrument of the right Sigla. Other IDs must equal
+                    ' FPGA and bootloader IDs fit any instrument of the right Sigla. Other IDs must equal
                     ' getFwType when the instrument reports a type, and are accepted as is when it
                     ' doesn't.
                     Select Case Fw.FirmwareId
-                        Case 2, 15 'FPGA, Bootloader
+                        Case FirmwareIds.FPGA, FirmwareIds.Bootloader
                             bOkType = True
                         Case Else
                             If c.FWType_isEnable Then
@@ -311,10 +311,10 @@ Public Class frmUpdater
 
 
                         Select Case Fw.FirmwareId
-                            Case 1, 5, 10
+                            Case FirmwareIds.MainFirmware, FirmwareIds.Alt1Firmware, FirmwareIds.MainSoftware
                                 lItem.SubItems.Add(sSelectedInstrumentVersion)
                                 thisVersion = New VMInstruments.DeviceVersion(c.Version(False))
-                            Case 2
+                            Case FirmwareIds.FPGA
                                 If instr IsNot Nothing Then
                                     Dim CurrentFpgaVersion As New VMInstruments.DeviceVersion(instr.FPGAVersion)
                                     thisVersion = CurrentFpgaVersion
@@ -328,7 +328,7 @@ Public Class frmUpdater
                                 Else
                                     lItem.SubItems.Add("?")
                                 End If
-                            Case 15
+                            Case FirmwareIds.Bootloader
                                 'Bootloader updating instruction
                                 If instr IsNot Nothing Then
                                     lItem.SubItems.Add(instr.BootloaderVersion)
