@@ -112,8 +112,8 @@ Public Class Firmware
 
         ' Whitespace is dropped and letters are upper-cased, so "fw >= 1.2" becomes the token
         ' "FW>=1.2".
-        For Each I2In In Require.ToCharArray()
-            Dim Lettera As String = I2In
+        For Each ch In Require.ToCharArray()
+            Dim Lettera As String = ch
             If Lettera = "(" Then
                 m_Requisites.Add(Lettera)
             ElseIf Lettera = "&" Or Lettera = "|" Or Lettera = ")" Or i = Require.Length Then
@@ -139,8 +139,8 @@ Public Class Firmware
         End If
         ' The variable name is the text before the first '>', '<' or '='; "FW>=1.2" registers
         ' "FW".
-        For Each I2 In Requisite
-            Dim Lettera As String = I2
+        For Each ch In Requisite
+            Dim Lettera As String = ch
             If Lettera = ">" Or Lettera = "<" Or Lettera = "=" Then
                 Exit For
             End If
@@ -171,23 +171,23 @@ Public Class Firmware
     Private Function ValRequisite(Func As String, Params As SortedList(Of String, Requisite)) As Boolean
         Dim b As Boolean = True
         Dim param As New List(Of String)
-        Dim Val As String = ""
         Dim op As String = ""
-        ' Every comparison character goes into Val and splits the text, so "FW>=1.2" gives Val
+        Dim word As String = ""
+        ' Every comparison character goes into op and splits the text, so "FW>=1.2" gives op
         ' ">=" and param {"FW", "1.2"}.
-        For Each I2 In Func.ToCharArray()
-            Dim Lettera As String = CStr(I2)
+        For Each ch In Func.ToCharArray()
+            Dim Lettera As String = CStr(ch)
             If Lettera = ">" Or Lettera = "<" Or Lettera = "=" Then
-                Val += Lettera
-                If op <> "" Then
-                    param.Add(op.Trim())
-                    op = ""
+                op += Lettera
+                If word <> "" Then
+                    param.Add(word.Trim())
+                    word = ""
                 End If
             Else
-                op += Lettera.ToUpper.Trim()
+                word += Lettera.ToUpper.Trim()
             End If
         Next
-        param.Add(op.Trim())
+        param.Add(word.Trim())
 
         ' A term without both a name and a version, or whose name is not in Params, leaves b True
         ' and updates nothing.
@@ -197,7 +197,7 @@ Public Class Firmware
                 If Params.Item(param.Item(0)).Version Is Nothing Then
                     b = False
                 Else
-                    Select Case Val
+                    Select Case op
                         Case ">"
                             b = (Params.Item(param.Item(0)).Version > v)
                         Case ">="
@@ -209,7 +209,7 @@ Public Class Firmware
                         Case "="
                             b = (Params.Item(param.Item(0)).Version = v)
                     End Select
-                    Params.Item(param.Item(0)).Op = Val
+                    Params.Item(param.Item(0)).Op = op
                     Params.Item(param.Item(0)).Need = v
                 End If
                 Params.Item(param.Item(0)).OK = b

@@ -10,10 +10,10 @@ Friend Class ReflashWizard
     End Function
 
     Protected Shared Function GetWizardForm(InstrName As String, Optional F As Form = Nothing) As Form
-        Dim f2 As Form = Nothing
+        Dim wizard As Form = Nothing
         Try
-            f2 = CType(Reflection.Assembly.GetExecutingAssembly().CreateInstance("ZenriVia25Service.frmWizReflashBL_" & InstrName), Form)
-            If f2 Is Nothing And F IsNot Nothing Then Throw New Exception("wizard class not found")
+            wizard = CType(Reflection.Assembly.GetExecutingAssembly().CreateInstance("ZenriVia25Service.frmWizReflashBL_" & InstrName), Form)
+            If wizard Is Nothing And F IsNot Nothing Then Throw New Exception("wizard class not found")
         Catch ex As Exception
             If F IsNot Nothing Then
                 PrettyMessageBox(F, My.Resources.sErrorLocatingAppropriateWizard, F.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -21,7 +21,7 @@ Friend Class ReflashWizard
             End If
             Return Nothing
         End Try
-        Return f2
+        Return wizard
     End Function
 
     Public Sub New(F As frmUpdater)

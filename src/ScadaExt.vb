@@ -61,7 +61,7 @@ Public Class ScadaExt : Inherits ScadaSvc.Scada
         upload_ok = ((e.Error Is Nothing) And (e.Cancelled = False))
     End Sub
 
-    Private Sub UpdateProgressChangedHandler(ByVal sender As Object, ByVal e As System.Net.UploadProgressChangedEventArgs)
+    Private Sub UploadProgressChangedHandler(ByVal sender As Object, ByVal e As System.Net.UploadProgressChangedEventArgs)
         percentage = e.ProgressPercentage
     End Sub
     Public ReadOnly Property LastError As Exception
@@ -87,7 +87,7 @@ Public Class ScadaExt : Inherits ScadaSvc.Scada
         percentage = 0
         m_Last_Error = Nothing
         AddHandler webClientUpload.UploadDataCompleted, AddressOf UploadCompletedHandler
-        AddHandler webClientUpload.UploadProgressChanged, AddressOf UpdateProgressChangedHandler
+        AddHandler webClientUpload.UploadProgressChanged, AddressOf UploadProgressChangedHandler
 
         webClientUpload.Headers.Add(HttpRequestHeader.ContentType, "application/octet-stream")
         webClientUpload.UploadDataAsync(New Uri(RemoveTrailingSlash(Me.Url) & "/uploadfile"), file)
@@ -123,7 +123,7 @@ Public Class ScadaExt : Inherits ScadaSvc.Scada
         ' Handlers are detached before disposing so a late completion cannot change this
         ' instance's flags.
         RemoveHandler webClientUpload.UploadDataCompleted, AddressOf UploadCompletedHandler
-        RemoveHandler webClientUpload.UploadProgressChanged, AddressOf UpdateProgressChangedHandler
+        RemoveHandler webClientUpload.UploadProgressChanged, AddressOf UploadProgressChangedHandler
         webClientUpload.Dispose()
         upload_started = False
         Return upload_ok

@@ -300,8 +300,8 @@ Public Class frmUpdater
                             End If
                         End If
                         lItem.SubItems.Add(Fw.FirmwareId.ToString)
-                        Dim newW As ListViewItem.ListViewSubItem
-                        newW = lItem.SubItems.Add(Fw.Version)
+                        Dim newVersionItem As ListViewItem.ListViewSubItem
+                        newVersionItem = lItem.SubItems.Add(Fw.Version)
 
                         ' Stays a default DeviceVersion for IDs outside 1, 2, 5, 10, 15, or when
                         ' no instrument matched. The comparisons below then run against that
@@ -347,19 +347,19 @@ Public Class frmUpdater
                         ' gives green and unchecked. An older version without flags (installed
                         ' 2.3, package 2.1) matches nothing and keeps the default state.
                         If sSelectedInstrumentVersion = My.Resources.sNotSelectedUpdater Then
-                            newW.ForeColor = Color.Gray
+                            newVersionItem.ForeColor = Color.Gray
                             lItem.ToolTipText = My.Resources.sVersionUnknown
                             lItem.Checked = True
                         ElseIf (Fw.ForceUpdate Or (Fw.ForceDowngrade And thisVersion > selectedVersion)) Or (Fw.Priority And selectedVersion > thisVersion) Then
-                            newW.ForeColor = Color.Red
+                            newVersionItem.ForeColor = Color.Red
                             lItem.ToolTipText = My.Resources.sVersionForced
                             lItem.Checked = True
                         ElseIf selectedVersion > thisVersion Or (Not Fw.FirmwareId = VMInstruments.eNode.Bootloader And c.IsBootloader) Then
-                            newW.ForeColor = Color.Blue
+                            newVersionItem.ForeColor = Color.Blue
                             lItem.ToolTipText = My.Resources.sVersionUpdate
                             lItem.Checked = True
                         ElseIf selectedVersion = thisVersion Then
-                            newW.ForeColor = Color.Green
+                            newVersionItem.ForeColor = Color.Green
                             lItem.ToolTipText = My.Resources.sVersionUpdated
                             lItem.Checked = False
                         End If

@@ -892,8 +892,8 @@ Module modUpdate
           ' three fields, or a non-numeric field, throws here. The Catch below then aborts the
           ' run. At or below 190827 the UI thread also blocks for 15 s.
           Dim ver As String = uptmp.Instrument.Version(False)
-          Dim veraa() As String = ver.Split(Convert.ToChar("."))
-          Dim version As Integer = Convert.ToInt32(veraa(2))
+          Dim verFields() As String = ver.Split(Convert.ToChar("."))
+          Dim version As Integer = Convert.ToInt32(verFields(2))
           Dim versiondefinedwork As Integer = 190827
           If version <= versiondefinedwork Then
               System.Threading.Thread.Sleep(15000)
@@ -1121,8 +1121,8 @@ Module modUpdate
       ' The abort request has its own Try, so a failing abort still lets the UI be restored.
       Try
         ScadaObject.UpdateAbort()
-      Catch EXAb1 As Exception
-        LogEvent(EXAb1)
+      Catch exAbort As Exception
+        LogEvent(exAbort)
       End Try
       frmMain.pbGlobalProgress.Value = 100
       frmMain.pbGlobalProgress.State = ProgressBarState.Error
