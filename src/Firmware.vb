@@ -144,7 +144,7 @@ Public Class Firmware
             If Lettera = ">" Or Lettera = "<" Or Lettera = "=" Then
                 Exit For
             End If
-            str += Lettera.ToUpper.ToString()
+            str += Lettera.ToUpper
         Next
 
         str = str.ToUpper.Trim()
@@ -234,7 +234,6 @@ Public Class Firmware
 
             Dim ris As Boolean = True
             Dim op As String = ""
-            Dim risg As Boolean = True
             Dim i As Integer = 0
 
             For i = 0 To Requisites.Count - 1
@@ -326,8 +325,7 @@ Public Class Firmware
         Get
             ' The two-digit id keeps ids 1-99 in numeric order when keys are compared as strings,
             ' e.g. "PA_02" before "PA_15".
-            Dim Sid = FirmwareId.ToString("00")
-            Return Instrument & "_" & Sid
+            Return Instrument & "_" & FirmwareId.ToString("00")
         End Get
     End Property
 
@@ -399,8 +397,7 @@ Public Class Firmware
             ' Display is read only for PA and VL. Other instruments keep the current value,
             ' UnKnown by default.
             If (Instrument = "PA" OrElse Instrument = "VL") Then
-                Dim a As String = modUpdate.ScadaObject.GetAttributeString("display").ToUpper
-                Select Case a
+                Select Case modUpdate.ScadaObject.GetAttributeString("display").ToUpper
                     Case "BW"
                         Display = eDeviceType.BW
                     Case "TFT"

@@ -41,12 +41,10 @@ Public Class ScadaExt : Inherits ScadaSvc.Scada
     ''' </summary>
     Public Function UpEmptyFile(ByVal size As Integer) As Boolean
         UpEmptyFile = False
-        Dim ret As Boolean
 
         Dim buffer_empty(size - 1) As Byte
         Array.Clear(buffer_empty, 0, size)
-        ret = Me.UploadFile(buffer_empty)
-        If ret Then
+        If Me.UploadFile(buffer_empty) Then
             LogEvent("Clear RAM Swap Scada", EventLogEntryType.Information)
             UpEmptyFile = True
         Else

@@ -40,7 +40,7 @@ Public Class frmUpdater
     ''' <summary>
     ''' Holds Nothing until Load picks the root folder for the system type.
     ''' </summary>
-    Dim m_VMRoot_Folder As String = m_VMRoot_Folder
+    Dim m_VMRoot_Folder As String
     Friend m_USBKeyCreation As Boolean
 
     ''' <summary>
@@ -517,12 +517,10 @@ Public Class frmUpdater
     Private Sub cmdF1_Click(sender As Object, e As EventArgs) Handles cmdF1.Click
         cSels.Clear()
         For Each itm As ListViewItem In lstStrums.CheckedItems
-            Dim FwS As FwSelected = CType(itm.Tag, FwSelected)
-            cSels.Add(FwS)
+            cSels.Add(CType(itm.Tag, FwSelected))
         Next
         For Each itm As ListViewItem In HideForUserFirmwares
-            Dim FwS As FwSelected = CType(itm.Tag, FwSelected)
-            cSels.Add(FwS)
+            cSels.Add(CType(itm.Tag, FwSelected))
         Next
         Me.DialogResult = cmdF1.DialogResult
     End Sub
@@ -767,11 +765,9 @@ Public Class frmUpdater
             If Res <> "" Then
                 Res = vbCrLf & Res & vbCrLf
             End If
-            Dim RetVal As DialogResult = PrettyMessageBox(Me,
-                                                          String.Format(My.Resources.sUsbKeyWrittenOk, curDrive, Res),
-                                                              Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Information)
-
-            If RetVal = Windows.Forms.DialogResult.Yes Then
+            If PrettyMessageBox(Me,
+                                String.Format(My.Resources.sUsbKeyWrittenOk, curDrive, Res),
+                                Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
                 If EjectMedia.EjectDisk(curDrive) Then
                     PrettyMessageBox(Me, My.Resources.sUsbKeySafelyRemovable,
                                      My.Resources.sUsbKeyEjectCompleted, MessageBoxButtons.OK, MessageBoxIcon.Information)

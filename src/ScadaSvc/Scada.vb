@@ -1193,7 +1193,7 @@ Namespace ScadaSvc
         Public Function GetUpdateState() As <System.Xml.Serialization.XmlElementAttribute("result", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> UploadState
             Dim results() As Object = Me.Invoke("GetUpdateState", New Object(-1) {})
             ' The double CType is an unboxing to UploadState and has no further effect.
-            Return CType(CType(results(0),UploadState),UploadState)
+            Return CType(results(0),UploadState)
         End Function
         
         Public Overloads Sub GetUpdateStateAsync()
@@ -1286,7 +1286,7 @@ Namespace ScadaSvc
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://www.scalevendor.example/VM25/scada2011", ResponseNamespace:="http://www.scalevendor.example/VM25/scada2011", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetUpdateAbortionCause() As <System.Xml.Serialization.XmlElementAttribute("result", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> AbortCause
             Dim results() As Object = Me.Invoke("GetUpdateAbortionCause", New Object(-1) {})
-            Return CType(CType(results(0),AbortCause),AbortCause)
+            Return CType(results(0),AbortCause)
         End Function
         
         Public Overloads Sub GetUpdateAbortionCauseAsync()
@@ -1314,7 +1314,7 @@ Namespace ScadaSvc
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("", RequestNamespace:="http://www.scalevendor.example/VM25/scada2011", ResponseNamespace:="http://www.scalevendor.example/VM25/scada2011", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetUpdateAbortionLastError() As <System.Xml.Serialization.XmlElementAttribute("result", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> fwupdateerrorcodes
             Dim results() As Object = Me.Invoke("GetUpdateAbortionLastError", New Object(-1) {})
-            Return CType(CType(results(0),fwupdateerrorcodes),fwupdateerrorcodes)
+            Return CType(results(0),fwupdateerrorcodes)
         End Function
         
         Public Overloads Sub GetUpdateAbortionLastErrorAsync()
