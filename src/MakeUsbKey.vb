@@ -53,12 +53,12 @@ Friend Class MakeUsbKey
         Dim bootInf As String = My.Resources.ResourceManager.GetString("BootInf_" & selectedFirmware.Key)
         Dim sFnome As String = selectedFirmware.Key + ".bin"
         If bootInf Is Nothing Then Throw New Exception(My.Resources.sNoBootIniFound)
-        Using sw As New IO.StreamWriter(drivename + "\Boot.inf")
+        Using sw As New IO.StreamWriter(drivename + "\" + UBOOT_INFFILE)
             sw.Write(bootInf.Replace("{file}", sFnome))
         End Using
 
         ' create MULTI.INF (so descr on boot screen vc is "firmware update", else it is "SI Update" that might confuse the final user)
-        If My.Settings.WriteMultiInf Then IO.File.WriteAllBytes(drivename + "\Multi.inf", New Byte() {})
+        If My.Settings.WriteMultiInf Then IO.File.WriteAllBytes(drivename + "\" + UBOOT_MULTIINF, New Byte() {})
 
         If Not F Is Nothing Then F.pbProgress.Value = 33 Else RaiseEvent ProgressWorker(33)
 
