@@ -891,8 +891,7 @@ Module modUpdate
           ' Takes the third dot-separated field of the device version as an integer. Fewer than
           ' three fields, or a non-numeric field, throws here. The Catch below then aborts the
           ' run. At or below 190827 the UI thread also blocks for 15 s.
-          Dim ver As String = uptmp.Instrument.Version(False)
-          Dim verFields() As String = ver.Split(Convert.ToChar("."))
+          Dim verFields() As String = uptmp.Instrument.Version(False).Split(Convert.ToChar("."))
           Dim version As Integer = Convert.ToInt32(verFields(2))
           Dim versiondefinedwork As Integer = 190827
           If version <= versiondefinedwork Then
@@ -1482,8 +1481,7 @@ Module modUpdate
   ''' the panel at its new IP.
   ''' </summary>
   Private Sub pollPanel_OnChangeIp(ByVal sender As Object, ByVal old_Address As String, ByVal new_address As String, ByVal port As Integer) Handles pollPanel.OnChangeIp
-    Dim processUP As FirmwareUpdateProcess = UpdateProcesses(current_update_process)
-    LogEvent(String.Format("IP {0} changed, new IP: {1}, old IP: {2}", processUP.Instrument.Description, new_address, old_Address), EventLogEntryType.Warning)
+    LogEvent(String.Format("IP {0} changed, new IP: {1}, old IP: {2}", UpdateProcesses(current_update_process).Instrument.Description, new_address, old_Address), EventLogEntryType.Warning)
     g_TCP_IP__ = new_address
     ' Update parameters
     InitScadaSoap()
@@ -1517,7 +1515,7 @@ Module modUpdate
           End If
         Case ClassAliveIPAddress.eStatusConnection.Lost
           ' Restarts the poller after a loss, so the next Alive is taken as the panel coming back.
-          DirectCast(sender, ClassAliveIPAddress).Reset()
+          cliAIP.Reset()
           Lostconnection = True
         Case ClassAliveIPAddress.eStatusConnection.Connected
           If killedscadamsgbox IsNot Nothing Then
