@@ -59,13 +59,13 @@ Module modUpdate
   Private WithEvents pollPanel As ClassAliveIPAddress
   Private killedscadamsgbox As MessageBoxShownEventArgs
 
-  ' Motivation of last update failure
   Private m_InExecution As Boolean = False
   ''' <summary>
   ''' While set, losing the SCADA connection is expected and does not end the run.
   ''' </summary>
   Private m_KilledScada As Boolean = False
 
+  ' Motivation of last update failure
   Private Enum eUpdateError
     None = 0
     Network = 1
