@@ -40,7 +40,7 @@ Public Class frmUpdater
     ''' <summary>
     ''' Holds Nothing until Load picks the root folder for the system type.
     ''' </summary>
-    Dim m_VMRoot_Folder As String = m_VMRoot_Folder
+    Dim m_VMRoot_Folder As String
     Friend m_USBKeyCreation As Boolean
 
     ''' <summary>
@@ -222,11 +222,11 @@ Public Class frmUpdater
                 ' one row.
                 For Each c As VMInstruments.Instrument In cDevsStrums.SelectedStrums.Values
                     Dim bOkType As Boolean
-                    ' IDs 2 and 15 fit any instrument of the right Sigla. Other IDs must equal
+                    ' FPGA and bootloader IDs fit any instrument of the right Sigla. Other IDs must equal
                     ' getFwType when the instrument reports a type, and are accepted as is when it
                     ' doesn't.
                     Select Case Fw.FirmwareId
-                        Case 2, 15 'FPGA, Bootloader
+                        Case FirmwareIds.FPGA, FirmwareIds.Bootloader
                             bOkType = True
                         Case Else
                             If c.FWType_isEnable Then
@@ -300,8 +300,8 @@ Public Class frmUpdater
                             End If
                         End If
                         lItem.SubItems.Add(Fw.FirmwareId.ToString)
-                        Dim newW As ListViewItem.ListViewSubItem
-                        newW = lItem.SubItems.Add(Fw.Version)
+                        Dim newVersionItem As ListViewItem.ListViewSubItem
+                        newVersionItem = lItem.SubItems.Add(Fw.Version)
 
                         ' Stays a default DeviceVersion for IDs outside 1, 2, 5, 10, 15, or when
                         ' no instrument matched. The comparisons below then run against that
@@ -311,10 +311,10 @@ Public Class frmUpdater
 
 
                         Select Case Fw.FirmwareId
-                            Case 1, 5, 10
+                            Case FirmwareIds.MainFirmware, FirmwareIds.Alt1Firmware, FirmwareIds.MainSoftware
                                 lItem.SubItems.Add(sSelectedInstrumentVersion)
                                 thisVersion = New VMInstruments.DeviceVersion(c.Version(False))
-                            Case 2
+                            Case FirmwareIds.FPGA
                                 If instr IsNot Nothing Then
                                     Dim CurrentFpgaVersion As New VMInstruments.DeviceVersion(instr.FPGAVersion)
                                     thisVersion = CurrentFpgaVersion
@@ -328,7 +328,7 @@ Public Class frmUpdater
                                 Else
                                     lItem.SubItems.Add("?")
                                 End If
-                            Case 15
+                            Case FirmwareIds.Bootloader
                                 'Bootloader updating instruction
                                 If instr IsNot Nothing Then
                                     lItem.SubItems.Add(instr.BootloaderVersion)
@@ -347,19 +347,19 @@ Public Class frmUpdater
                         ' gives green and unchecked. An older version without flags (installed
                         ' 2.3, package 2.1) matches nothing and keeps the default state.
                         If sSelectedInstrumentVersion = My.Resources.sNotSelectedUpdater Then
-                            newW.ForeColor = Color.Gray
+                            newVersionItem.ForeColor = Color.Gray
                             lItem.ToolTipText = My.Resources.sVersionUnknown
                             lItem.Checked = True
                         ElseIf (Fw.ForceUpdate Or (Fw.ForceDowngrade And thisVersion > selectedVersion)) Or (Fw.Priority And selectedVersion > thisVersion) Then
-                            newW.ForeColor = Color.Red
+                            newVersionItem.ForeColor = Color.Red
                             lItem.ToolTipText = My.Resources.sVersionForced
                             lItem.Checked = True
                         ElseIf selectedVersion > thisVersion Or (Not Fw.FirmwareId = VMInstruments.eNode.Bootloader And c.IsBootloader) Then
-                            newW.ForeColor = Color.Blue
+                            newVersionItem.ForeColor = Color.Blue
                             lItem.ToolTipText = My.Resources.sVersionUpdate
                             lItem.Checked = True
                         ElseIf selectedVersion = thisVersion Then
-                            newW.ForeColor = Color.Green
+                            newVersionItem.ForeColor = Color.Green
                             lItem.ToolTipText = My.Resources.sVersionUpdated
                             lItem.Checked = False
                         End If
@@ -517,12 +517,10 @@ Public Class frmUpdater
     Private Sub cmdF1_Click(sender As Object, e As EventArgs) Handles cmdF1.Click
         cSels.Clear()
         For Each itm As ListViewItem In lstStrums.CheckedItems
-            Dim FwS As FwSelected = CType(itm.Tag, FwSelected)
-            cSels.Add(FwS)
+            cSels.Add(CType(itm.Tag, FwSelected))
         Next
         For Each itm As ListViewItem In HideForUserFirmwares
-            Dim FwS As FwSelected = CType(itm.Tag, FwSelected)
-            cSels.Add(FwS)
+            cSels.Add(CType(itm.Tag, FwSelected))
         Next
         Me.DialogResult = cmdF1.DialogResult
     End Sub
@@ -767,11 +765,9 @@ Public Class frmUpdater
             If Res <> "" Then
                 Res = vbCrLf & Res & vbCrLf
             End If
-            Dim RetVal As DialogResult = PrettyMessageBox(Me,
-                                                          String.Format(My.Resources.sUsbKeyWrittenOk, curDrive, Res),
-                                                              Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Information)
-
-            If RetVal = Windows.Forms.DialogResult.Yes Then
+            If PrettyMessageBox(Me,
+                                String.Format(My.Resources.sUsbKeyWrittenOk, curDrive, Res),
+                                Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
                 If EjectMedia.EjectDisk(curDrive) Then
                     PrettyMessageBox(Me, My.Resources.sUsbKeySafelyRemovable,
                                      My.Resources.sUsbKeyEjectCompleted, MessageBoxButtons.OK, MessageBoxIcon.Information)
