@@ -861,14 +861,14 @@ Public Class VMSystem
         End Get
     End Property
 
-    Private ba As Boolean
+    Private m_Closing As Boolean
 
     Public Sub CloseConnection(Optional ForceCloseScada As Boolean = False)
-        If (ba) Then
+        If (m_Closing) Then
             Return
         End If
 
-        ba = True
+        m_Closing = True
 
         If (Me.IsService) Then
             Bck_Exit()
@@ -945,7 +945,7 @@ Public Class VMSystem
 
         LogEvent(String.Format("Close Connection {0}", My.Application.Info.AssemblyName), EventLogEntryType.Information)
 
-        ba = False
+        m_Closing = False
 
         RaiseEvent OnScadaDisconnect(Me)
 
