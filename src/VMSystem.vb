@@ -531,7 +531,7 @@ Public Class VMSystem
 
                             If (Me.m_tcpClient.Connected) Then
 
-                                m_HMICode = SendHMIId(m_tcpClient, 73, 5000)
+                                m_HMICode = SendHMIId(m_tcpClient, SCADA_CCMD_SETID, 5000)
 
                                 If (m_HMICode = 0) Then ' skip , we find myelf with a back_up connection
                                     CheckServiceBusy(eBck_Result.Busy)
@@ -782,7 +782,7 @@ Public Class VMSystem
         Return SendHMIId(m_tcpClient)
     End Function
 
-    Friend Function SendHMIId(tcp As TcpClient, Optional cmd As Byte = 73, Optional ReceiveTimeOut As Integer = 2000, Optional ClientType As Byte = 4, Optional HMIID As Integer = 0) As Integer
+    Friend Function SendHMIId(tcp As TcpClient, Optional cmd As Byte = SCADA_CCMD_SETID, Optional ReceiveTimeOut As Integer = 2000, Optional ClientType As Byte = eClientType.Service, Optional HMIID As Integer = 0) As Integer
         Dim hmicode As Integer = -1
         Dim ackres As eBck_Result = eBck_Result.eBck_R_Ukw
         Dim btmp(1) As Byte
@@ -1972,7 +1972,7 @@ Public Class VMSystem
                                         ' size analisi
                                         bTmp(4) = tcpStream.ReadByte()
                                         lenBuff = bTmp(4)
-                                        typeResp = 1
+                                        typeResp = TYPE_RESP
                                         bTypeheadder = True
 
                                     End If
@@ -1990,7 +1990,7 @@ Public Class VMSystem
                                     tcpStream.Read(bTmp, 3, 2)
                                     SwapByte(bTmp, 3, 2)
                                     lenBuff = BitConverter.ToInt16(bTmp, 3)
-                                    typeResp = 2
+                                    typeResp = TYPE_ERS_
                                     bTypeheadder = True
 
                                 End If
@@ -2055,7 +2055,7 @@ Public Class VMSystem
 
         Try
 
-            If (iType = 1) Then
+            If (iType = TYPE_RESP) Then
 
                 wLen = CType(Buff(4), Short)
                 bCmd = CByte(Buff(5))

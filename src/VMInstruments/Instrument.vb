@@ -1101,7 +1101,7 @@ Public Class Instrument
         Try
             If Not Connected Then
                 m_VmConn.Connect()
-                m_VmSys.SendHMIId(m_VmConn.tcpClient, 73, 2000, 4, m_VmSys.HMI_IdCode)
+                m_VmSys.SendHMIId(m_VmConn.tcpClient, VMSystem.SCADA_CCMD_SETID, 2000, eClientType.Service, m_VmSys.HMI_IdCode)
                 If m_VmConn.isConnected Then
                     LogEvent(String.Format("Device Connected: {0}", Description), EventLogEntryType.Information)
                 Else
