@@ -209,11 +209,11 @@ Public Class frmRestore
 
         ' Setting Checked raises CheckedChanged only when the value changes. That handler writes
         ' the same bit back and calls UpdateRestoreEnabled.
-        chkWork.Checked = (m_RstMsk And 1) <> 0
-        chkWheel.Checked = (m_RstMsk And 8) <> 0
-        chkOptions.Checked = (m_RstMsk And 2) <> 0
-        chkSetup.Checked = (m_RstMsk And 16) <> 0
-        chkCalib.Checked = (m_RstMsk And 4) <> 0
+        chkWork.Checked = (m_RstMsk And BCK_MSK_WORK) <> 0
+        chkWheel.Checked = (m_RstMsk And BCK_MSK_EQCM) <> 0
+        chkOptions.Checked = (m_RstMsk And BCK_MSK_OPZ) <> 0
+        chkSetup.Checked = (m_RstMsk And BCK_MSK_STUP) <> 0
+        chkCalib.Checked = (m_RstMsk And BCK_MSK_TART) <> 0
     End Sub
 
     ''' <summary>
@@ -349,45 +349,45 @@ Public Class frmRestore
 
     Private Sub chkWork_CheckedChanged(sender As Object, e As EventArgs) Handles chkWork.CheckedChanged
         If chkWork.Checked Then
-            m_RstMsk = m_RstMsk Or 1
+            m_RstMsk = m_RstMsk Or BCK_MSK_WORK
         Else
-            m_RstMsk = m_RstMsk And (Not 1)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_WORK)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkSetup_CheckedChanged(sender As Object, e As EventArgs) Handles chkSetup.CheckedChanged
         If chkSetup.Checked Then
-            m_RstMsk = m_RstMsk Or 16
+            m_RstMsk = m_RstMsk Or BCK_MSK_STUP
         Else
-            m_RstMsk = m_RstMsk And (Not 16)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_STUP)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkCalib_CheckedChanged(sender As Object, e As EventArgs) Handles chkCalib.CheckedChanged
         If chkCalib.Checked Then
-            m_RstMsk = m_RstMsk Or 4
+            m_RstMsk = m_RstMsk Or BCK_MSK_TART
         Else
-            m_RstMsk = m_RstMsk And (Not 4)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_TART)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkOptions_CheckedChanged(sender As Object, e As EventArgs) Handles chkOptions.CheckedChanged
         If chkOptions.Checked Then
-            m_RstMsk = m_RstMsk Or 2
+            m_RstMsk = m_RstMsk Or BCK_MSK_OPZ
         Else
-            m_RstMsk = m_RstMsk And (Not 2)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_OPZ)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkWheel_CheckedChanged(sender As Object, e As EventArgs) Handles chkWheel.CheckedChanged
         If chkWheel.Checked Then
-            m_RstMsk = m_RstMsk Or 8
+            m_RstMsk = m_RstMsk Or BCK_MSK_EQCM
         Else
-            m_RstMsk = m_RstMsk And (Not 8)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_EQCM)
         End If
         UpdateRestoreEnabled()
     End Sub

@@ -1414,7 +1414,7 @@ ExecuteStream:
         strMsg = cDev.Key & " - " & strMsg
         If IsSupervisor And IsWarning Then
             If MsgBox(strMsg, MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
-                m_RstMode = (m_RstMode Or &H1000)
+                m_RstMode = (m_RstMode Or BCK_MSK_FORCE)
                 Return True
             Else
                 ' Cancelling raises DevFilError with an empty message, since the user has already
