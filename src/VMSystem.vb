@@ -1256,8 +1256,7 @@ Public Class VMSystem
             Array.Copy(Buff, 0L, bTmpCmd, 11L, nByte)
 
             bTmpCmd = ScadaPrepECmd(bTmpCmd)
-            Dim ackres As eBck_Result = Me.ScadaDataExchange(m_tcpClient, bTmpCmd, bTmpRes, 10000)
-            Return ackres
+            Return Me.ScadaDataExchange(m_tcpClient, bTmpCmd, bTmpRes, 10000)
 
         Catch ex As Exception
             LogEvent(ex, "")
@@ -1427,8 +1426,6 @@ Public Class VMSystem
         Dim bTmpCmd() As Byte = {}
         Dim bRes() As Byte = {}
 
-        Dim ackres As eBck_Result
-
         Try
             ReDim bTmpCmd(5 + nByte)
 
@@ -1441,9 +1438,7 @@ Public Class VMSystem
             Array.Copy(Buff, 0, bTmpCmd, 6, nByte)
 
             bTmpCmd = ScadaPrepCmd(bTmpCmd)
-            ackres = ScadaDataExchange(m_tcpClient, bTmpCmd, bRes, 10000)
-
-            Return ackres
+            Return ScadaDataExchange(m_tcpClient, bTmpCmd, bRes, 10000)
 
         Catch ex As Exception
             LogEvent(ex, "")
@@ -2093,11 +2088,7 @@ Public Class VMSystem
     End Function
 
     Private Shared Function ChkSumTest(ByRef Buff() As Byte) As Boolean
-        Dim bRes As Boolean
-
-        bRes = ChkSumCalc(Buff) = 0
-
-        Return bRes
+        Return ChkSumCalc(Buff) = 0
 
     End Function
 

@@ -985,8 +985,7 @@ Public Class Instrument
                 End If
                 If eRtn = eBck_Result.OK Then
                     VMSystem.SwapByte(Value, 0, 2)
-                    Dim nStatus As UInt16 = BitConverter.ToUInt16(Value, 0)
-                    Return nStatus
+                    Return BitConverter.ToUInt16(Value, 0)
                 Else
                     ' &HFFFF marks a failed read.
                     Return &HFFFF

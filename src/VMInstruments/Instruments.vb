@@ -356,11 +356,10 @@ Public Class Instruments
     Default Public ReadOnly Property Device(skey As String) As Instrument
         Get
             Dim ltmp As Instrument
-            Dim stmp = skey
             Try
                 ' Case-insensitive match on the key; only skey is trimmed. Any exception during
                 ' the search yields Nothing.
-                ltmp = Devices.Find(Function(dev) dev.Key.ToUpper = stmp.ToUpper.Trim)
+                ltmp = Devices.Find(Function(dev) dev.Key.ToUpper = skey.ToUpper.Trim)
             Catch ex As Exception
                 ltmp = Nothing
             End Try
