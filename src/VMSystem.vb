@@ -2053,14 +2053,14 @@ Public Class VMSystem
             If (iType = TYPE_RESP) Then
 
                 wLen = CType(Buff(4), Short)
-                bCmd = CByte(Buff(5))
+                bCmd = Buff(5)
 
                 ReDim bTmp(wLen + 2)
                 Array.Copy(Buff, 4, bTmp, 0, wLen + 2)
             Else
 
                 wLen = BitConverter.ToInt16(Buff, 3)
-                bCmd = CByte(Buff(5))
+                bCmd = Buff(5)
 
                 ReDim bTmp(wLen + 3)
                 Array.Copy(Buff, 3, bTmp, 0, wLen + 3)

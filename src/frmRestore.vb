@@ -269,9 +269,9 @@ Public Class frmRestore
 
             iLI.SubItems(1).Text = de.Value.Sigla
             iLI.SubItems(2).Text = de.Value.Version(False)
-            If iLI.Tag IsNot Nothing AndAlso TypeOf iLI.Tag Is KeyValuePair(Of VMInstruments.Instrument, VMInstruments.Instrument) AndAlso CType(iLI.Tag, Object).value IsNot Nothing Then
-                iLI.SubItems(4).Text = CType(CType(iLI.Tag, Object).value, VMInstruments.Instrument).Version(False)
-                iLI.SubItems(5).Text = CType(CType(iLI.Tag, Object).value, VMInstruments.Instrument)(False)
+            If iLI.Tag IsNot Nothing AndAlso TypeOf iLI.Tag Is KeyValuePair(Of VMInstruments.Instrument, VMInstruments.Instrument) AndAlso iLI.Tag.value IsNot Nothing Then
+                iLI.SubItems(4).Text = CType(iLI.Tag.value, VMInstruments.Instrument).Version(False)
+                iLI.SubItems(5).Text = CType(iLI.Tag.value, VMInstruments.Instrument)(False)
             Else
                 iLI.SubItems(4).Text = ""
                 iLI.SubItems(5).Text = ""

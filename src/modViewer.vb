@@ -184,7 +184,7 @@ Module modViewer
                             ' = 12. Val gives 0 when no digits follow.
                             sd.EEid = Asc(Mid(strm(False), 1, 1))
 
-                            sd.EEver = CDbl(Val(Mid(strm(False), 3, strm(False).Length - 2)))
+                            sd.EEver = Val(Mid(strm(False), 3, strm(False).Length - 2))
 
                             ' The buffer is always exactly size bytes. Longer data is cut off, and
                             ' shorter data is zero-padded: 6000 bytes in an 8192-byte buffer leave
@@ -198,7 +198,7 @@ Module modViewer
                             End If
 
                             sd.pEE = memTextEE
-                            sd.DataLen = CType(size, UInt16)
+                            sd.DataLen = size
 
                             If BckGetEEName(CType(strm.Type, UShort), sd, sEeName, sPathH) = 0 Then
                                 FileH = sEeName.ToString
@@ -271,7 +271,7 @@ Module modViewer
                                     Else
                                         ' The shown code is 1 when the NoOpen call failed, 2 when
                                         ' waiting timed out, otherwise AnalisiFile's return.
-                                        modTaskDialogs.PrettyMessageBox(frmMain, String.Format("{0} [{1}]", My.Resources.sErrorOccurred, nf), CType(frmMain, Form).Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                        modTaskDialogs.PrettyMessageBox(frmMain, String.Format("{0} [{1}]", My.Resources.sErrorOccurred, nf), frmMain.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                         Try
                                             IO.File.Delete(sFileOut)
                                         Catch ex As Exception
@@ -290,12 +290,12 @@ Module modViewer
                                         End Try
                                     End If
                                 Else
-                                    modTaskDialogs.PrettyMessageBox(frmMain, String.Format(My.Resources.sErrorMakeDirectory, TempFolder), CType(frmMain, Form).Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    modTaskDialogs.PrettyMessageBox(frmMain, String.Format(My.Resources.sErrorMakeDirectory, TempFolder), frmMain.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End If
                                 frmMain.Cursor = Cursors.Default
 
                             Else
-                                modTaskDialogs.PrettyMessageBox(frmMain, String.Format(My.Resources.sViewerUnparsableBackup, strm.VisDescr), CType(frmMain, Form).Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                modTaskDialogs.PrettyMessageBox(frmMain, String.Format(My.Resources.sViewerUnparsableBackup, strm.VisDescr), frmMain.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End If
 
                             Marshal.FreeCoTaskMem(memTextEE)

@@ -67,7 +67,7 @@ Public Class Instruments
     ''' </summary>
     Friend Shared Function RetriveScadaClient(ByVal Dev As Instrument, ByVal VMsys As VMSystem, ByRef eAck As eBck_Result) As Instrument
         Dim cTmp As Instrument
-        If Not CBool(Dev.IdClient < 252) Then
+        If Not (Dev.IdClient < 252) Then
             cTmp = GetScadaClient(Dev.IdClient, eClientType.OCX, VMsys, eAck)
         Else
             cTmp = GetScadaClient(Dev.IdClient, CByte(Dev.Type - 20), VMsys, eAck)
@@ -433,8 +433,8 @@ Public Class Instruments
             Dim iMinor As Integer
             Dim iMajor As Integer
             ' A footer version of 115 gives 11.5, plus the stored build and revision.
-            iMinor = CInt(m_Ft.ServiceVer Mod 10)
-            iMajor = CInt(m_Ft.ServiceVer \ 10)
+            iMinor = m_Ft.ServiceVer Mod 10
+            iMajor = m_Ft.ServiceVer \ 10
             Return New Version(iMajor, iMinor, m_Ft.ServiceBuild, m_Ft.ServiceRevision)
         End Get
     End Property
