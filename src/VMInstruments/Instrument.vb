@@ -542,7 +542,7 @@ Public Class Instrument
     Public ReadOnly Property Display As eDeviceType
         Get
             Dim Value(0) As Byte
-            Dim c2 As Byte = 255
+            Dim nDisplayType As Byte = 255
             If m_Display = eDeviceType.UnKnown Then
                 ' The direct display query needs version 110 and formatted revision 4656 or later
                 ' for panels and VMLink, and 120 and 4660 for HMI and OCX. It tests the cached
@@ -602,10 +602,10 @@ Public Class Instrument
                     Dim vsArray() As String = sOutput.Trim.Split(vbCr)
                     Dim sValue As String = Left(vsArray(vsArray.Length - 1).Trim, 1)
                     ' A non-numeric answer becomes 255, which maps to UnKnown.
-                    If Not Byte.TryParse(sValue, c2) Then
-                        c2 = 255
+                    If Not Byte.TryParse(sValue, nDisplayType) Then
+                        nDisplayType = 255
                     End If
-                    Select Case c2
+                    Select Case nDisplayType
                         Case 0
                             m_Display = eDeviceType.BW
                         Case 1, 2
@@ -843,7 +843,7 @@ Public Class Instrument
         If m_FwTypeFWID = &HFE Or ForceRead Then
             VerApp = New DeviceVersion
             VerBoot = New DeviceVersion
-            Dim flag As Boolean = False
+            Dim bReadType As Boolean = False
             If m_FWTypeValid Then
                 If IsBootloader Then
                     VerBoot = New DeviceVersion(m_FwTypeBLValidVer)
@@ -856,18 +856,18 @@ Public Class Instrument
                         ' version block, with the length taken from the bootloader entry.
                         TabPar.Par = m_uVer_.Par + m_uVer_.Npar + 1
                         TabPar.Npar = m_FwTypeBL.Npar
-                        flag = True
+                        bReadType = True
                     End If
                 Else
                     VerBoot = New DeviceVersion(m_FwTypeAppValidVer)
                     VerApp = New DeviceVersion(sVers)
                     If VerApp >= VerBoot Then
                         TabPar = m_FwTypeAPP
-                        flag = True
+                        bReadType = True
                     End If
                 End If
             End If
-            If flag Then
+            If bReadType Then
                 ReDim Buff(TabPar.Npar - 1)
                 If m_AddrC <> &HFF Then
                     m_Err__ = VMSystem.SCADA_SlaveRD(m_VmConn.tcpClient, m_AddrC, TabPar.Tab, TabPar.Par, TabPar.Npar, Buff)
@@ -1244,7 +1244,7 @@ Public Class Instrument
 
     Friend Function Bck_Verify(ByRef errAdr As Integer) As eBck_Result
         Dim nADr As Integer
-        Dim Equals As Boolean = False
+        Dim bDiffers As Boolean = False
         For nADr = 0 To m_EE_Sz - 1
             ' Compares only up to the shorter buffer, so an empty restore buffer verifies as OK.
             If nADr >= m_EE_Sz Or nADr >= m_RstBuff.Length Then Exit For
@@ -1252,12 +1252,11 @@ Public Class Instrument
                 Bck_Verify = eBck_Result.eBck_R_ErrVfy
                 ' errAdr is written only on a mismatch.
                 errAdr = nADr
-                ' Equals is set when a difference is found.
-                Equals = True
+                bDiffers = True
                 Exit For
             End If
         Next
-        If Not Equals Then
+        If Not bDiffers Then
             Bck_Verify = eBck_Result.OK
         End If
     End Function

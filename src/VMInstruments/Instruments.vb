@@ -89,8 +89,8 @@ Public Class Instruments
     Friend Shared Function GetScadaClient(ByVal Id As Byte, ByVal Type As eClientType, ByVal VmSys As VMSystem, ByRef eAck As eBck_Result) As Instrument
         Const RETRY_CLIENT                  As Integer = 5
         Dim bBuff(3)                        As Byte
-        Dim iVer(3)                         As Byte
-        Dim iDimErr(1)                      As Byte
+        Dim iLenBytes(3)                    As Byte
+        Dim iEEVer(1)                       As Byte
         Dim iAdd                            As Byte
         Dim iLen                            As UInteger
         Dim stStrum                         As stc_strm
@@ -124,9 +124,9 @@ Public Class Instruments
                             System.Threading.Thread.Sleep(500)
                             eAck = VmSys.ClientData_Rd(Id, 1, 0, 4, bBuff)
                             If eAck = eBck_Result.OK Then
-                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 2, iVer)
-                                VMSystem.SwapByte(iVer, 0, 2)
-                                iLen = BitConverter.ToUInt16(iVer, 0)
+                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 2, iLenBytes)
+                                VMSystem.SwapByte(iLenBytes, 0, 2)
+                                iLen = BitConverter.ToUInt16(iLenBytes, 0)
                             Else
                                 iLen = 0
                                 bMyErr = True
@@ -141,9 +141,9 @@ Public Class Instruments
                             System.Threading.Thread.Sleep(500)
                             eAck = VmSys.ClientData_Rd(Id, 1, 0, 4, bBuff)
                             If eAck = eBck_Result.OK Then
-                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 2, iVer)
-                                VMSystem.SwapByte(iVer, 0, 2)
-                                iLen = BitConverter.ToUInt16(iVer, 0)
+                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 2, iLenBytes)
+                                VMSystem.SwapByte(iLenBytes, 0, 2)
+                                iLen = BitConverter.ToUInt16(iLenBytes, 0)
                             Else
                                 iLen = 0
                                 bMyErr = True
@@ -157,9 +157,9 @@ Public Class Instruments
                             eAck = VmSys.ClientData_Rd(Id, 1, 0, 4, bBuff)
                             If eAck = eBck_Result.OK Then
                                 ' Read Len
-                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 4, iVer)
-                                VMSystem.SwapByte(iVer, 0, 4)
-                                iLen = BitConverter.ToUInt32(iVer, 0)
+                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 4, iLenBytes)
+                                VMSystem.SwapByte(iLenBytes, 0, 4)
+                                iLen = BitConverter.ToUInt32(iLenBytes, 0)
                             Else
                                 iLen = 0
                                 bMyErr = True
@@ -173,9 +173,9 @@ Public Class Instruments
                             eAck = VmSys.ClientData_Rd(Id, 1, 0, 4, bBuff)
                             If eAck = eBck_Result.OK Then
                                 ' Read Len
-                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 4, iVer)
-                                VMSystem.SwapByte(iVer, 0, 4)
-                                iLen = BitConverter.ToUInt32(iVer, 0)
+                                eAck = VmSys.ClientData_Rd(Id, 1, 4, 4, iLenBytes)
+                                VMSystem.SwapByte(iLenBytes, 0, 4)
+                                iLen = BitConverter.ToUInt32(iLenBytes, 0)
                             Else
                                 iLen = 0
                                 bMyErr = True
@@ -208,7 +208,7 @@ Public Class Instruments
                             If eAck = eBck_Result.OK Then
                                 ' Two bytes: the memory version character code and its number,
                                 ' shown below as "X-n".
-                                eAck = VmSys.SCADA_SlaveEEP_RD(0, 0, 2, iDimErr)
+                                eAck = VmSys.SCADA_SlaveEEP_RD(0, 0, 2, iEEVer)
                             End If
                             If eAck = eBck_Result.OK Then
                                 ' bBuff holds the version word at offset 0 and the revision word
@@ -229,7 +229,7 @@ Public Class Instruments
                                 If VmSys.SystemType(False) = ltmp.SystemType Then
                                     LogEvent(String.Format("Client Found: {0} {1}", [Enum].Parse(GetType(eClientType), Type), Id), EventLogEntryType.Information)
 
-                                    ltmp.EEVersion(False) = Chr(iDimErr(0)) & "-" & iDimErr(1).ToString
+                                    ltmp.EEVersion(False) = Chr(iEEVer(0)) & "-" & iEEVer(1).ToString
                                     VmSys.SystemType(False) = ltmp.SystemType
                                     LogEvent(String.Format("Client {0} {1} v{2}", [Enum].Parse(GetType(eClientType), Type), Id, ltmp.Version(False)), EventLogEntryType.Information)
                                     LogEvent(String.Format("Client {0} {1} EE Version: {2}", [Enum].Parse(GetType(eClientType), Type), Id, ltmp.EEVersion(False)), EventLogEntryType.Information)
@@ -1131,7 +1131,7 @@ Public Class Instruments
         Dim iSwVer As UInt16
         Dim sKey As String
         Dim sVers As String
-        Dim sEESize As String
+        Dim sEEVer As String
         Dim lLen As UInteger
         Dim bPrg() As Byte = {}
         Dim eAck As ePFM_Result = ePFM_Result.PFM_ERFILE
@@ -1221,7 +1221,7 @@ ExecuteStream:
                     ' Byte 27 holds the character code and byte 26 the number, because SaveFile
                     ' writes (code << 8) + number as a little-endian word. For "A-3" the bytes are
                     ' 03 41, and the text read back is "A-3".
-                    sEESize = (Chr(bBck(27))) & "-" & bBck(26).ToString
+                    sEEVer = (Chr(bBck(27))) & "-" & bBck(26).ToString
                     sVers = GetFmtVersion(iSwVer, iSwRev)
                     ReDim bPrg(lLen - 1)
                     m_FS.Read(bPrg, 0, lLen)
@@ -1269,7 +1269,7 @@ ExecuteStream:
                         j += 1
                         cDev = New Instrument(m_VmSys, stConfig)
                         cDev.Version(False) = sVers
-                        cDev.EEVersion(False) = sEESize
+                        cDev.EEVersion(False) = sEEVer
                         cDev.Bck_FilBuffer = bPrg
                         ' A later record with the same key is logged and dropped; the first one
                         ' read is kept.
@@ -1304,7 +1304,7 @@ ExecuteStream:
                                 cDev = New Instrument(m_VmSys, stConfig)
 
                                 cDev.Version(False) = sVers
-                                cDev.EEVersion(False) = sEESize
+                                cDev.EEVersion(False) = sEEVer
                                 cDev.Bck_FilBuffer = bPrg
                                 If Not m_FilS.ContainsKey(cDev.Key) Then
                                     m_FilS.Add(cDev.Key, cDev)
@@ -1332,7 +1332,7 @@ ExecuteStream:
                                 stConfig.SystemType = m_VmSys.SystemType
                                 cDev = New Instrument(m_VmSys, stConfig)
                                 cDev.Version(False) = sVers
-                                cDev.EEVersion(False) = sEESize
+                                cDev.EEVersion(False) = sEEVer
                                 cDev.Bck_FilBuffer = bPrg
                                 ' Aggiunge gli strumenti da file con indirizzo del disp connesso
                                 stConfig.Enb = 255
@@ -1353,7 +1353,7 @@ ExecuteStream:
                                 j += 1
                                 RestoreDevice = New Instrument(m_VmSys, stConfig)
                                 RestoreDevice.Version(False) = sVers
-                                RestoreDevice.EEVersion(False) = sEESize
+                                RestoreDevice.EEVersion(False) = sEEVer
                                 RestoreDevice.Bck_FilBuffer = bPrg
                                 If Not m_FilS.ContainsKey(RestoreDevice.Key) Then
 
