@@ -81,7 +81,7 @@ Public Class frmRestore
 
         Dim sDevNotInZip As New List(Of String)
         Dim sDevNotFound As New List(Of String)
-        Dim sDevNotSelected As New List(Of String)
+        Dim sDevPaired As New List(Of String)
 
         ResizeFontControls(Me)
 
@@ -151,7 +151,7 @@ Public Class frmRestore
                 If cDevBckFind IsNot Nothing Then
                     m_RestDev.Add(cDevBckFind, cDev)
                     ' Paired devices are left out of the missing-device warning below.
-                    sDevNotSelected.Add(cDevBckFind.Key)
+                    sDevPaired.Add(cDevBckFind.Key)
                 End If
             Catch ex As Exception
                 sDevNotFound.Add(cDev.VisDescr)
@@ -159,9 +159,9 @@ Public Class frmRestore
             End Try
         Next
 
-        If sDevNotSelected.Count > 0 Then
+        If sDevPaired.Count > 0 Then
             For Each de As KeyValuePair(Of String, VMInstruments.Instrument) In m_SelDev
-                If Not sDevNotSelected.Contains(de.Key) Then
+                If Not sDevPaired.Contains(de.Key) Then
 
                     Dim cDev As VMInstruments.Instrument
                     Try

@@ -85,7 +85,7 @@ Module modViewer
         Dim sEeName As New StringBuilder(50)
         Dim sPathH As New StringBuilder(50)
 
-        Dim frm2 As New frmViewer
+        Dim frmView As New frmViewer
 
         Dim Result As VMInstruments.ePFM_Result
 
@@ -139,12 +139,12 @@ Module modViewer
             End Select
             'open file header
             If cDevsStrums.GetFileStrumInfo(fname, Result) Then
-                frm2.lblFile.Text = fname
-                frm2.LblServiceVer.Text = "v" & GetHumanReadableVersion(cDevsStrums.ServiceVer)
-                frm2.LblMode.Text = String.Format("BACKUP TYPE: {0}", cDevsStrums.HeadFileMode.ToString)
+                frmView.lblFile.Text = fname
+                frmView.LblServiceVer.Text = "v" & GetHumanReadableVersion(cDevsStrums.ServiceVer)
+                frmView.LblMode.Text = String.Format("BACKUP TYPE: {0}", cDevsStrums.HeadFileMode.ToString)
 
-                If frm2.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                    For Each strm In frm2.SelectedStrums
+                If frmView.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                    For Each strm In frmView.SelectedStrums
                         If strm.Type = VMInstruments.InstrType.PC Then
                             TestoXML = ToFileNamePart(strm.VisDescr) & ".xml"
                             ' TestoXML has no folder, so the XML lands in the current working
