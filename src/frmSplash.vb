@@ -4,7 +4,5 @@
 Public NotInheritable Class frmSplash
     Private Sub Form_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Icon = My.Resources.Balance
-        If My.Application.Info.Title = "" Then
-        End If
     End Sub
 End Class
