@@ -23,7 +23,6 @@ Module Program
         S.Load(If(data = "", DefaultData, File.ReadAllText(data)))
         StartScadaHttp()
         StartTcp()
-        ' Further listeners (other files) are started here.
         StartVMLink()
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
