@@ -531,7 +531,7 @@ Public Class VMSystem
 
                             If (Me.m_tcpClient.Connected) Then
 
-                                m_HMICode = SendHMIId(m_tcpClient, 73, 5000)
+                                m_HMICode = SendHMIId(m_tcpClient, SCADA_CCMD_SETID, 5000)
 
                                 If (m_HMICode = 0) Then ' skip , we find myelf with a back_up connection
                                     CheckServiceBusy(eBck_Result.Busy)
@@ -782,7 +782,7 @@ Public Class VMSystem
         Return SendHMIId(m_tcpClient)
     End Function
 
-    Friend Function SendHMIId(tcp As TcpClient, Optional cmd As Byte = 73, Optional ReceiveTimeOut As Integer = 2000, Optional ClientType As Byte = 4, Optional HMIID As Integer = 0) As Integer
+    Friend Function SendHMIId(tcp As TcpClient, Optional cmd As Byte = SCADA_CCMD_SETID, Optional ReceiveTimeOut As Integer = 2000, Optional ClientType As Byte = eClientType.Service, Optional HMIID As Integer = 0) As Integer
         Dim hmicode As Integer = -1
         Dim ackres As eBck_Result = eBck_Result.eBck_R_Ukw
         Dim btmp(1) As Byte
@@ -861,14 +861,14 @@ Public Class VMSystem
         End Get
     End Property
 
-    Private ba As Boolean
+    Private m_Closing As Boolean
 
     Public Sub CloseConnection(Optional ForceCloseScada As Boolean = False)
-        If (ba) Then
+        If (m_Closing) Then
             Return
         End If
 
-        ba = True
+        m_Closing = True
 
         If (Me.IsService) Then
             Bck_Exit()
@@ -945,7 +945,7 @@ Public Class VMSystem
 
         LogEvent(String.Format("Close Connection {0}", My.Application.Info.AssemblyName), EventLogEntryType.Information)
 
-        ba = False
+        m_Closing = False
 
         RaiseEvent OnScadaDisconnect(Me)
 
@@ -1256,8 +1256,7 @@ Public Class VMSystem
             Array.Copy(Buff, 0L, bTmpCmd, 11L, nByte)
 
             bTmpCmd = ScadaPrepECmd(bTmpCmd)
-            Dim ackres As eBck_Result = Me.ScadaDataExchange(m_tcpClient, bTmpCmd, bTmpRes, 10000)
-            Return ackres
+            Return Me.ScadaDataExchange(m_tcpClient, bTmpCmd, bTmpRes, 10000)
 
         Catch ex As Exception
             LogEvent(ex, "")
@@ -1427,8 +1426,6 @@ Public Class VMSystem
         Dim bTmpCmd() As Byte = {}
         Dim bRes() As Byte = {}
 
-        Dim ackres As eBck_Result
-
         Try
             ReDim bTmpCmd(5 + nByte)
 
@@ -1441,9 +1438,7 @@ Public Class VMSystem
             Array.Copy(Buff, 0, bTmpCmd, 6, nByte)
 
             bTmpCmd = ScadaPrepCmd(bTmpCmd)
-            ackres = ScadaDataExchange(m_tcpClient, bTmpCmd, bRes, 10000)
-
-            Return ackres
+            Return ScadaDataExchange(m_tcpClient, bTmpCmd, bRes, 10000)
 
         Catch ex As Exception
             LogEvent(ex, "")
@@ -1972,7 +1967,7 @@ Public Class VMSystem
                                         ' size analisi
                                         bTmp(4) = tcpStream.ReadByte()
                                         lenBuff = bTmp(4)
-                                        typeResp = 1
+                                        typeResp = TYPE_RESP
                                         bTypeheadder = True
 
                                     End If
@@ -1990,7 +1985,7 @@ Public Class VMSystem
                                     tcpStream.Read(bTmp, 3, 2)
                                     SwapByte(bTmp, 3, 2)
                                     lenBuff = BitConverter.ToInt16(bTmp, 3)
-                                    typeResp = 2
+                                    typeResp = TYPE_ERS_
                                     bTypeheadder = True
 
                                 End If
@@ -2055,17 +2050,17 @@ Public Class VMSystem
 
         Try
 
-            If (iType = 1) Then
+            If (iType = TYPE_RESP) Then
 
                 wLen = CType(Buff(4), Short)
-                bCmd = CByte(Buff(5))
+                bCmd = Buff(5)
 
                 ReDim bTmp(wLen + 2)
                 Array.Copy(Buff, 4, bTmp, 0, wLen + 2)
             Else
 
                 wLen = BitConverter.ToInt16(Buff, 3)
-                bCmd = CByte(Buff(5))
+                bCmd = Buff(5)
 
                 ReDim bTmp(wLen + 3)
                 Array.Copy(Buff, 3, bTmp, 0, wLen + 3)
@@ -2093,11 +2088,7 @@ Public Class VMSystem
     End Function
 
     Private Shared Function ChkSumTest(ByRef Buff() As Byte) As Boolean
-        Dim bRes As Boolean
-
-        bRes = ChkSumCalc(Buff) = 0
-
-        Return bRes
+        Return ChkSumCalc(Buff) = 0
 
     End Function
 

@@ -81,7 +81,7 @@ Public Class frmRestore
 
         Dim sDevNotInZip As New List(Of String)
         Dim sDevNotFound As New List(Of String)
-        Dim sDevNotSelected As New List(Of String)
+        Dim sDevPaired As New List(Of String)
 
         ResizeFontControls(Me)
 
@@ -151,7 +151,7 @@ Public Class frmRestore
                 If cDevBckFind IsNot Nothing Then
                     m_RestDev.Add(cDevBckFind, cDev)
                     ' Paired devices are left out of the missing-device warning below.
-                    sDevNotSelected.Add(cDevBckFind.Key)
+                    sDevPaired.Add(cDevBckFind.Key)
                 End If
             Catch ex As Exception
                 sDevNotFound.Add(cDev.VisDescr)
@@ -159,9 +159,9 @@ Public Class frmRestore
             End Try
         Next
 
-        If sDevNotSelected.Count > 0 Then
+        If sDevPaired.Count > 0 Then
             For Each de As KeyValuePair(Of String, VMInstruments.Instrument) In m_SelDev
-                If Not sDevNotSelected.Contains(de.Key) Then
+                If Not sDevPaired.Contains(de.Key) Then
 
                     Dim cDev As VMInstruments.Instrument
                     Try
@@ -209,11 +209,11 @@ Public Class frmRestore
 
         ' Setting Checked raises CheckedChanged only when the value changes. That handler writes
         ' the same bit back and calls UpdateRestoreEnabled.
-        chkWork.Checked = (m_RstMsk And 1) <> 0
-        chkWheel.Checked = (m_RstMsk And 8) <> 0
-        chkOptions.Checked = (m_RstMsk And 2) <> 0
-        chkSetup.Checked = (m_RstMsk And 16) <> 0
-        chkCalib.Checked = (m_RstMsk And 4) <> 0
+        chkWork.Checked = (m_RstMsk And BCK_MSK_WORK) <> 0
+        chkWheel.Checked = (m_RstMsk And BCK_MSK_EQCM) <> 0
+        chkOptions.Checked = (m_RstMsk And BCK_MSK_OPZ) <> 0
+        chkSetup.Checked = (m_RstMsk And BCK_MSK_STUP) <> 0
+        chkCalib.Checked = (m_RstMsk And BCK_MSK_TART) <> 0
     End Sub
 
     ''' <summary>
@@ -269,9 +269,9 @@ Public Class frmRestore
 
             iLI.SubItems(1).Text = de.Value.Sigla
             iLI.SubItems(2).Text = de.Value.Version(False)
-            If iLI.Tag IsNot Nothing AndAlso TypeOf iLI.Tag Is KeyValuePair(Of VMInstruments.Instrument, VMInstruments.Instrument) AndAlso CType(iLI.Tag, Object).value IsNot Nothing Then
-                iLI.SubItems(4).Text = CType(CType(iLI.Tag, Object).value, VMInstruments.Instrument).Version(False)
-                iLI.SubItems(5).Text = CType(CType(iLI.Tag, Object).value, VMInstruments.Instrument)(False)
+            If iLI.Tag IsNot Nothing AndAlso TypeOf iLI.Tag Is KeyValuePair(Of VMInstruments.Instrument, VMInstruments.Instrument) AndAlso iLI.Tag.value IsNot Nothing Then
+                iLI.SubItems(4).Text = CType(iLI.Tag.value, VMInstruments.Instrument).Version(False)
+                iLI.SubItems(5).Text = CType(iLI.Tag.value, VMInstruments.Instrument)(False)
             Else
                 iLI.SubItems(4).Text = ""
                 iLI.SubItems(5).Text = ""
@@ -349,45 +349,45 @@ Public Class frmRestore
 
     Private Sub chkWork_CheckedChanged(sender As Object, e As EventArgs) Handles chkWork.CheckedChanged
         If chkWork.Checked Then
-            m_RstMsk = m_RstMsk Or 1
+            m_RstMsk = m_RstMsk Or BCK_MSK_WORK
         Else
-            m_RstMsk = m_RstMsk And (Not 1)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_WORK)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkSetup_CheckedChanged(sender As Object, e As EventArgs) Handles chkSetup.CheckedChanged
         If chkSetup.Checked Then
-            m_RstMsk = m_RstMsk Or 16
+            m_RstMsk = m_RstMsk Or BCK_MSK_STUP
         Else
-            m_RstMsk = m_RstMsk And (Not 16)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_STUP)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkCalib_CheckedChanged(sender As Object, e As EventArgs) Handles chkCalib.CheckedChanged
         If chkCalib.Checked Then
-            m_RstMsk = m_RstMsk Or 4
+            m_RstMsk = m_RstMsk Or BCK_MSK_TART
         Else
-            m_RstMsk = m_RstMsk And (Not 4)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_TART)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkOptions_CheckedChanged(sender As Object, e As EventArgs) Handles chkOptions.CheckedChanged
         If chkOptions.Checked Then
-            m_RstMsk = m_RstMsk Or 2
+            m_RstMsk = m_RstMsk Or BCK_MSK_OPZ
         Else
-            m_RstMsk = m_RstMsk And (Not 2)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_OPZ)
         End If
         UpdateRestoreEnabled()
     End Sub
 
     Private Sub chkWheel_CheckedChanged(sender As Object, e As EventArgs) Handles chkWheel.CheckedChanged
         If chkWheel.Checked Then
-            m_RstMsk = m_RstMsk Or 8
+            m_RstMsk = m_RstMsk Or BCK_MSK_EQCM
         Else
-            m_RstMsk = m_RstMsk And (Not 8)
+            m_RstMsk = m_RstMsk And (Not BCK_MSK_EQCM)
         End If
         UpdateRestoreEnabled()
     End Sub
