@@ -2,8 +2,6 @@ Imports CymeLio.VMInstruments
 Imports System.ComponentModel
 Imports System.Drawing
 
-Imports ScadaExt
-
 ''' <summary>
 ''' One pending update of a firmware on an instrument, tied to its progress bar and list view status
 ''' cell. Jobs sort by Key.

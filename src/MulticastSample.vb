@@ -208,9 +208,7 @@ Friend Class MulticastSample
     Public Sub Sender()
         ' Every exception is swallowed, so a failed search gives the caller no sign of failure.
         Try
-            Dim count As Integer
             Dim remoteEndpoint As Net.IPEndPoint
-            Dim MulticastCount As Integer
             Dim index As Integer
 
             ' Only interfaces flagged in SelectedNet send. Each sends one frame to every joined
@@ -220,7 +218,6 @@ Friend Class MulticastSample
                     For j = 0 To mcastEndpoint_Send(i).multicastJoinList.Count - 1
                         remoteEndpoint = New Net.IPEndPoint(mcastEndpoint_Send(i).multicastJoinList.Item(j), mcastEndpoint_Send(i).localport)
 
-                        Dim sendcount As Integer
                         index = 0
                         mcastEndpoint_Send(i).SetSendInterface(mcastEndpoint_Send(i).localInterfaceList.Item(0))
                         Try
@@ -241,7 +238,7 @@ Friend Class MulticastSample
                             Array.Copy(BitConverter.GetBytes(MULTICAST_SEND_LEN - MULTICAST_HEAD_LEN), 0, mcastEndpoint_Send(i).dataBuffer, index, 2)
                             index = index + 2
 
-                            sendcount = mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
+                            mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
                         Catch ex As System.Net.Sockets.SocketException
                         End Try
                     Next
@@ -263,11 +260,8 @@ Friend Class MulticastSample
             If (m_bSelectedNet(i)) Then
                 For j = 0 To mcastEndpoint_Send(i).multicastJoinList.Count - 1
                     Dim remoteEndpoint As Net.IPEndPoint
-                    Dim MulticastCount As Integer
                     Dim index As Integer
                     Dim macString() As String
-                    Dim macAdd(5) As Byte
-                    Dim sendcount As Integer
 
 
                     remoteEndpoint = New Net.IPEndPoint(mcastEndpoint_Send(i).multicastJoinList.Item(j), mcastEndpoint_Send(i).localport)
@@ -310,7 +304,7 @@ Friend Class MulticastSample
                             index = index + 1
                         Next
 
-                        sendcount = mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
+                        mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
                     Catch ex As System.Net.Sockets.SocketException
                     End Try
                 Next
@@ -360,11 +354,8 @@ Friend Class MulticastSample
             If (m_bSelectedNet(i)) Then
                 For j = 0 To mcastEndpoint_Send(i).multicastJoinList.Count - 1
                     Dim remoteEndpoint As Net.IPEndPoint
-                    Dim MulticastCount As Integer
                     Dim index As Integer
                     Dim macString() As String
-                    Dim macAdd(5) As Byte
-                    Dim sendcount As Integer
                     Dim bDevName() As Byte
                     Dim encoder As New System.Text.UTF8Encoding
 
@@ -446,7 +437,7 @@ Friend Class MulticastSample
                         Array.Copy(bDevName, 0, mcastEndpoint_Send(i).dataBuffer, index, bDevName.Length)
 
                         Beep()
-                        sendcount = mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
+                        mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
                     Catch ex As System.Net.Sockets.SocketException
                     End Try
                 Next
@@ -462,11 +453,8 @@ Friend Class MulticastSample
             If (m_bSelectedNet(i)) Then
                 For j = 0 To mcastEndpoint_Send(i).multicastJoinList.Count - 1
                     Dim remoteEndpoint As Net.IPEndPoint
-                    Dim MulticastCount As Integer
                     Dim index As Integer
                     Dim macString() As String
-                    Dim macAdd(5) As Byte
-                    Dim sendcount As Integer
                     Dim bDevName() As Byte
                     Dim encoder As New System.Text.UTF8Encoding
 
@@ -548,7 +536,7 @@ Friend Class MulticastSample
                         bDevName = encoder.GetBytes(Param.device_name)
                         Array.Copy(bDevName, 0, mcastEndpoint_Send(i).dataBuffer, index, bDevName.Length)
                         Beep()
-                        sendcount = mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
+                        mcastEndpoint_Send(i).mcastSocket.SendTo(mcastEndpoint_Send(i).dataBuffer, remoteEndpoint)
                     Catch ex As System.Net.Sockets.SocketException
                         Beep()
                     End Try

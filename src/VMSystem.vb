@@ -502,7 +502,6 @@ Public Class VMSystem
 
         Dim btmp(0) As Byte
 
-        Dim bTempError As Boolean = False
 
         Dim nIdTry As Integer = 0
 
@@ -516,7 +515,6 @@ Public Class VMSystem
             End If
 
             Dim bInitError As Boolean
-            Dim sInfo As ProcessStartInfo = New ProcessStartInfo
 
             m_LoadScada = False
 
@@ -1014,7 +1012,6 @@ Public Class VMSystem
     Public Function DeviceScan(ByVal EnableMask As UInt32) As eBck_Result
 
         Dim bTmpSnd() As Byte
-        Dim bTmpTmp(0) As Byte
 
         Dim bBuff() As Byte
         Dim buff() As Byte = {}
@@ -1239,8 +1236,6 @@ Public Class VMSystem
             Dim bTmpCmd() As Byte = {}
             Dim bTmpRes(0) As Byte
 
-            Dim iSeq As Integer = 0
-            Dim bytTmp() As Byte
 
             ReDim bTmpCmd(10 + nByte)
             bTmpCmd(0) = SCADA_CECMD_BCKW ' SCADA WR EEP 
@@ -1275,7 +1270,6 @@ Public Class VMSystem
             Dim bTmpCmd(SCADA_OVERHEAD + 4) As Byte
             Dim bTmpRcv(nByte) As Byte
 
-            Dim iSeq As Integer = 0
 
             bTmpCmd(0) = SCADA_CECMD_BCKR ' SCADA RD EEP 
             Array.Copy(BitConverter.GetBytes(Addr), 0, bTmpCmd, 1, 2)
@@ -1488,7 +1482,6 @@ Public Class VMSystem
         Dim ackres As eBck_Result = eBck_Result.eBck_R_Ukw
         Dim stream As NetworkStream
 
-        Dim iTmp As Integer
 
         If (tcp.Connected) AndAlso (tcp.Client.Connected) Then
 
@@ -1751,7 +1744,6 @@ Public Class VMSystem
     Public Sub Bck_Enter()
 
         Dim bTmpCmd(4) As Byte
-        Const len As Integer = 6  'byte
         Dim bTmpRep(255) As Byte
 
         If (Me.IsConnected) Then
@@ -1790,7 +1782,6 @@ Public Class VMSystem
     Public Sub Bck_Exit()
 
         Dim bTmpCmd(4) As Byte
-        Const len As Integer = 6  'byte
         Dim bTmpRep(255) As Byte
 
         If (Me.IsConnected) Then
@@ -1903,7 +1894,6 @@ Public Class VMSystem
     End Function
 
     Public Shared Sub BufferFlush(ByRef cStream As NetworkStream, ByRef cClient As TcpClient)
-        Dim bRes As Boolean
         Dim bTmpRes() As Byte = {}
 
         'local client disconnect
@@ -1929,7 +1919,6 @@ Public Class VMSystem
         Const LEN_OVERHEAD As Integer = 6
 
         Dim lenBuff As Short
-        Dim iNS As Integer
         Dim bTypeheadder As Boolean = False
 
         Dim typeResp As Integer
@@ -2045,7 +2034,6 @@ Public Class VMSystem
         Dim bTmpRes() As Byte = {}
         Dim bTmp() As Byte = {}
         Dim wLen As Short
-        Dim cmdRes As Integer = -1
         Dim bCmd As Byte
 
         Try

@@ -82,7 +82,6 @@ Public Class frmScanDev
 
             m_IP = New String(0) {}
 
-            Dim Interfacce As Integer = 0
             Dim cont As Integer = 0
             For Each address As IPAddress In System.Net.Dns.GetHostEntry(Dns.GetHostName).AddressList
                 If (address.AddressFamily = Sockets.AddressFamily.InterNetwork) Then
@@ -151,7 +150,6 @@ Public Class frmScanDev
         Dim Cont As Integer = 0
         Dim bTrovato As Boolean = False
 
-        Dim bContinue As Boolean = True
         bTrovato = False
 
         'Ricerco il dispositivo

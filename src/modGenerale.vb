@@ -422,7 +422,6 @@ Module modGenerale
     ''' and logging is set up before the later steps write to it.
     ''' </summary>
     Public Sub InitApp()
-        Dim bArr(50) As Byte
         'Salvo il thread principale
         g_MainThread = Threading.Thread.CurrentThread
         cVMSys = New VMSystem

@@ -1177,7 +1177,6 @@ Module modUpdate
     If Aborted OrElse m_Error = eUpdateError.Network Then
       frmMain.ConnectionClose()
     Else
-      Dim AllupdateSuccessful As Boolean
 
       cVMSys.StopPolling()
 

@@ -90,17 +90,14 @@ Module modViewer
         Dim Result As VMInstruments.ePFM_Result
 
         Dim sd As stc_dll_hd
-        Dim htmp As VMInstruments.stc_file_footer
         Dim strm As VMInstruments.Instrument
         Dim TestoXML As String
-        Dim myutf8Enc As New UTF8Encoding
 
         ' Stays True unless the retry loop reaches AnalisiFile. While True, the tmp file is
         ' polled, copied, opened and deleted.
         Dim ForceTmpFile As Boolean = True
 
         sd = New stc_dll_hd
-        htmp = New VMInstruments.stc_file_footer
         fd1.FileName = ""
         Dim sPathOpen As String = modUpdate.GetLastDirectoryFolder("BACKUP", Application.StartupPath & My.Settings.FOLDER_BACKUP)
         If sPathOpen <> "" Then

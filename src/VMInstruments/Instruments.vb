@@ -1434,7 +1434,6 @@ ExecuteStream:
         Dim iEEPrgBcksize As UInt16 = 0
         Dim pBuff As IntPtr
         Dim pBuffTmp As IntPtr
-        Dim bResult As Boolean = False
         Dim bReportOK As Boolean = False
         Dim bResultRetry As Boolean = False
         Dim bError As Boolean = True
