@@ -350,7 +350,6 @@ Public Class ClassAliveIPAddress : Implements IDisposable
     Private m_stateConnection As eStatusConnection = eStatusConnection.UnKnown
 
     Private Sub m_timerAlive_Tick(ByVal stateInfo As Object)
-        Dim autoEvent As Threading.AutoResetEvent = CType(stateInfo, Threading.AutoResetEvent)
         ' Connected never times out; any other state does once m_startTimer is more than m_timeout
         ' seconds old.
         If Not m_stateConnection = eStatusConnection.Connected Then

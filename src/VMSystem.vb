@@ -304,7 +304,7 @@ Public Class VMSystem
                 value = 80
             End If
 
-            Me.m_HMICode = CByte(value)
+            Me.m_HMICode = value
         End Set
 
     End Property
@@ -1305,13 +1305,10 @@ Public Class VMSystem
     Public Shared Function SCADA_SlaveRdE(tcp As TcpClient, ByVal iTab As UShort, ByVal iPar As UShort, ByVal iLen As UShort, ByRef Buff() As Byte) As eBck_Result
         Dim bTmpCmd(SCADA_OVERHEAD) As Byte
         Dim bRes() As Byte = {}
-        Dim sTmp As String
 
         Dim ackres As eBck_Result = eBck_Result.Busy
 
         Try
-
-            sTmp = CUInt(iTab) & " - " & CUInt(iPar) & " - " & CUInt(iLen)
 
             bTmpCmd(0) = SCADA_SCMD_ERD
             Array.Copy(BitConverter.GetBytes(iTab), 0, bTmpCmd, 1, 2)
@@ -2158,26 +2155,26 @@ Public Class VMSystem
 
             If (bRes) Then
                 Select Case bTmp(0)
-                    Case Asc("S")
+                    Case SCADA_LISTENER_SERVICE_E
 
                         m_IsService_ = True
 
-                    Case Asc("s")
+                    Case SCADA_LISTENER_SERVICE_O
 
                         m_IsService_ = False
-                    Case Asc("U")
+                    Case SCADA_LISTENER_UNPLUGGED
 
                         m_IsUnplug_B = True
 
-                    Case Asc("u")
+                    Case SCADA_LISTENER_CONNECTED
 
                         m_IsUnplug_B = False
 
-                    Case Asc("E")
+                    Case SCADA_LISTENER_BACKUP__E
 
                         m_IsInBackup = True
 
-                    Case Asc("e")
+                    Case SCADA_LISTENER_BACKUP__O
 
                         m_IsInBackup = False
 
@@ -2262,8 +2259,6 @@ Public Class VMSystem
     End Sub
 
     Private Sub tCheckTcp_Tick(sender As Object, e As EventArgs) Handles m_tCheckTcp.Tick
-
-        Dim t As ClassTimerThreading = CType(sender, ClassTimerThreading)
 
         If Not (IsConnected) Then
 

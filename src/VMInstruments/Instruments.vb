@@ -278,7 +278,6 @@ Public Class Instruments
     ''' version above 32767 sets the text to "Error", while the numeric fields keep the values read.
     ''' </summary>
     Public Shared Function DecodeVersion(Buff As Byte()) As DeviceVersion
-        Dim ret As eBck_Result = eBck_Result.OK
         Dim version As New DeviceVersion
         VMSystem.SwapByte(Buff, 0, 2)
         version.SwVersion = BitConverter.ToUInt16(Buff, 0)
@@ -287,7 +286,6 @@ Public Class Instruments
         version.sVersion = GetFmtVersion(version.SwVersion, version.SwRevision)
 
         If version.SwVersion > Short.MaxValue Then
-            ret = eBck_Result.InvalidDevice
             version.sVersion = "Error"
         End If
         Return version
