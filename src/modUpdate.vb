@@ -1098,8 +1098,9 @@ Module modUpdate
           frmMain.lblUpdatePhaseDescri.Text = String.Format("[{0}/{1}] {2}", current_update_process + 1, UpdateProcesses.Count, My.Resources.sAwaitingFwSelfValidation)
         End With
       Else
-        ' Not Device update phase types
-        If Not scada.IsUpdateInProgress Then
+        ' Not Device update phase types. An update that has finished since the state was read is
+        ' not stopped here: the next tick reads Finished and records it.
+        If Not scada.IsUpdateInProgress AndAlso scada.GetUpdateState() <> UploadState.Finished Then
           StopUpdate()
           RestoreUIAfterUpdate()
         Else

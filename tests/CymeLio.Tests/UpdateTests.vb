@@ -27,7 +27,7 @@ Public Class UpdateTests
     ''' Updates instrument key from file: F1 in the firmware dialog, then the run to its end; with abort, F2 of
     ''' the main window once the row shows some progress. The texts of the boxes shown are returned.
     ''' </summary>
-    Private Shared Function RunUpdate(key As String, file As String, Optional abort As Boolean = False) As String
+    Private Shared Function RunUpdate(key As String, file As String, Optional abort As Boolean = False, Optional url As String = Nothing) As String
         Dim frm As frmMain = TestEnv.Connected()
         SelectOnly(key)
         frm.SetCommandsForOp(frmMain.eBck_Action.eBck_Update)
@@ -36,6 +36,7 @@ Public Class UpdateTests
             AddHandler t.Tick, Sub() Application.OpenForms.OfType(Of frmUpdater).Where(Function(f) f.lstStrums.Items.Count > 0).ToList.ForEach(Sub(f) f.cmdF1.PerformClick())
             modUpdate.UpdateFirmware(file)
         End Using
+        If url IsNot Nothing Then ScadaObject.Url = url
         Using ans As New DialogAnswerer(DialogResult.OK)
             Do While modUpdate.IsUpdateInProgress
                 Dim st As String = frm.lstStrums.Items(key).SubItems(LST_COL_STS).Text
@@ -84,9 +85,46 @@ Public Class UpdateTests
         Assert.Equal(1, timeouts)
     End Sub
 
+    ''' <summary>
+    ''' Passes the program's calls on to VMSim's SCADA web service; once a state read has answered
+    ''' WaitingForEndAck, the next call is held until the update has finished.
+    ''' </summary>
+    Private Shared Sub PassOn(l As HttpListener)
+        Dim service As String = "http://127.0.0.1:" & (SimPort + 2)
+        Dim stateRead As Byte() = Nothing, ending As Boolean
+        Try
+            Do
+                Dim ctx As HttpListenerContext = l.GetContext()
+                Dim body As Byte() = New BinaryReader(ctx.Request.InputStream).ReadBytes(CInt(ctx.Request.ContentLength64))
+                Dim isStateRead As Boolean = Text.Encoding.UTF8.GetString(body).Contains("<GetUpdateState")
+                If isStateRead Then stateRead = body
+                Using wc As New WebClient
+                    wc.Headers(HttpRequestHeader.ContentType) = ctx.Request.ContentType
+                    Do While ending AndAlso Not Text.Encoding.UTF8.GetString(wc.UploadData(service, stateRead)).Contains(">Finished<")
+                        Threading.Thread.Sleep(50)
+                    Loop
+                    Dim reply As Byte() = wc.UploadData(service & ctx.Request.RawUrl, body)
+                    ending = isStateRead AndAlso Text.Encoding.UTF8.GetString(reply).Contains(">WaitingForEndAck<")
+                    ctx.Response.ContentType = wc.ResponseHeaders(HttpResponseHeader.ContentType)
+                    ctx.Response.OutputStream.Write(reply, 0, reply.Length)
+                End Using
+                ctx.Response.Close()
+            Loop
+        Catch ex As Exception When Not l.IsListening
+        End Try
+    End Sub
+
     <Fact>
     Public Sub UpdateFromSamplePackageFinishesAndRescanShowsNewVersion()
-        Dim shown As String = RunUpdate("MN1", Path.Combine(PkgDir, "sample.bspkg"))
+        ' The update ends between the tick's state read and its in-progress read, and is still recorded.
+        Dim shown As String
+        Using l As New HttpListener
+            Dim url As String = String.Format("http://127.0.0.1:{0}/", FreePort())
+            l.Prefixes.Add(url)
+            l.Start()
+            Threading.Tasks.Task.Run(Sub() PassOn(l))
+            shown = RunUpdate("MN1", Path.Combine(PkgDir, "sample.bspkg"), url:=url)
+        End Using
         Assert.Contains(CymeLio.My.Resources.sUpdateCompletedSuccessfully, shown)
         Assert.Equal("12.1.220301", TestEnv.MainForm.lstStrums.Items("MN1").SubItems(LST_COL_VER).Text)
     End Sub
