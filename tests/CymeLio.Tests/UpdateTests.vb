@@ -90,7 +90,6 @@ Public Class UpdateTests
     ''' WaitingForEndAck, the next call is held until the update has finished.
     ''' </summary>
     Private Shared Sub PassOn(l As HttpListener)
-        Dim service As String = "http://127.0.0.1:" & (SimPort + 2)
         Dim stateRead As Byte() = Nothing, ending As Boolean
         Try
             Do
@@ -100,10 +99,10 @@ Public Class UpdateTests
                 If isStateRead Then stateRead = body
                 Using wc As New WebClient
                     wc.Headers(HttpRequestHeader.ContentType) = ctx.Request.ContentType
-                    Do While ending AndAlso Not Text.Encoding.UTF8.GetString(wc.UploadData(service, stateRead)).Contains(">Finished<")
+                    Do While ending AndAlso Not Text.Encoding.UTF8.GetString(wc.UploadData(GetScadaServiceAddress(), stateRead)).Contains(">Finished<")
                         Threading.Thread.Sleep(50)
                     Loop
-                    Dim reply As Byte() = wc.UploadData(service & ctx.Request.RawUrl, body)
+                    Dim reply As Byte() = wc.UploadData(GetScadaServiceAddress() & ctx.Request.RawUrl, body)
                     ending = isStateRead AndAlso Text.Encoding.UTF8.GetString(reply).Contains(">WaitingForEndAck<")
                     ctx.Response.ContentType = wc.ResponseHeaders(HttpResponseHeader.ContentType)
                     ctx.Response.OutputStream.Write(reply, 0, reply.Length)
